@@ -7,9 +7,6 @@ Imports System.IO
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Declare Function SetParent Lib "user32" (ByVal hWndChild As IntPtr, ByVal hWndNewParent As IntPtr) As Integer
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
-
     Public Structure RECT
         Public Left As Integer
         Public Top As Integer

@@ -8,8 +8,6 @@ Imports System.Threading.Thread
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
-
     Private Sub ComputeSheet(ByVal sender As System.Object, ByVal e As System.EventArgs)
         If TextBox2.Text = "" Or TextBox6.Text = "" Then
             ToolStripStatusLabel1.Text = "请先进行 两点定位 ，确定截屏区域"
@@ -84,7 +82,7 @@ Partial Public Class Form1
         khend.Range = khapp.GetCamera(1).Range
         khend.Tilt = khapp.GetCamera(1).Tilt
         khend.Azimuth = khapp.GetCamera(1).Azimuth
-        khend.FocusPointAltitudeMode = AltitudeModeGE.AltitudeModeRelativeToGround
+        khend.FocusPointAltitudeMode = AltitudeModeGE.RelativeToGroundAltitudeGE
 
         '存入eps 终值视点
         Thread.Sleep(iSleep)
@@ -92,7 +90,7 @@ Partial Public Class Form1
         khv.FocusPointLongitude = (Me.lon1 + Me.lon2) / 2
         khv.FocusPointLatitude = (Me.la1 + Me.la2) / 2
         khv.FocusPointAltitude = 0
-        khv.FocusPointAltitudeMode = AltitudeModeGE.AltitudeModeRelativeToGround
+        khv.FocusPointAltitudeMode = AltitudeModeGE.RelativeToGroundAltitudeGE
         khv.Range = range0
         khv.Tilt = 0
         khv.Azimuth = 0

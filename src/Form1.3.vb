@@ -470,6 +470,7 @@ Partial Public Class Form1
         ToolStripStatusLabel2.Text = "    "
         If ifPtsc = True Then
             ToolStripStatusLabel1.Text = PtscFile + " 截屏和拼图已完成，请点击 拼图信息 查看拼图文件和相关坐标信息"
+            Button15.Enabled = True
         Else
             ToolStripStatusLabel1.Text = "无法存盘拼图文件，请重新生成文件"
         End If

@@ -74,7 +74,7 @@ Partial Public Class Form1
                 adGrid = 200
             ElseIf Form5.RadioButton4.Checked = True Then
                 adGrid = 700
-            ElseIf Form5.RadioButton3.Checked = True Then
+            ElseIf Form5.RadioButton5.Checked = True Then
                 adGrid = 800
             Else
                 adGrid = 500

@@ -3,10 +3,6 @@ Imports EARTHLib
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 
-    Public Declare Function GetParent Lib "user32" (ByVal hwnd As Integer) As Integer
-    Public Declare Function ShowWindow Lib "user32" (ByVal hwnd As Integer, ByVal nCmdShow As Integer) As Integer
-    Public Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Integer)
-
 #Region "综合处理"
     Private Sub CalMandN() '计算取图先计算M、N黑边范围
         Dim pXL, pYL, pXH, pYH As Decimal

@@ -1,0 +1,97 @@
+Imports System.Reflection
+Imports System.Threading
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+' Runs the program on one UI thread, starts it as My.Application does, and plays the user's part
+' in its dialogs.
+Friend Module Ui
+    Private host As Control
+
+    Friend Sub Run(ByVal action As Action)
+        If host Is Nothing Then
+            Dim ready As New ManualResetEvent(False)
+            Dim t As New Thread(Sub()
+                                    host = New Control()
+                                    host.CreateControl()
+                                    ready.Set()
+                                    Application.Run()
+                                End Sub)
+            t.SetApartmentState(ApartmentState.STA)
+            t.IsBackground = True
+            t.Start()
+            ready.WaitOne()
+        End If
+        Dim failure As Exception = Nothing
+        host.Invoke(Sub()
+                        Try
+                            action()
+                        Catch ex As Exception
+                            failure = ex
+                        End Try
+                    End Sub)
+        If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
+    End Sub
+
+    ' Starts the program: Form1, the main form, shown with its settings file removed first.
+    Friend Function Start(Optional ByVal keepConfig As Boolean = False) As GEtScreen.Form1
+        If Not keepConfig Then IO.File.Delete(Application.StartupPath & "\Config.ini")
+        Dim f As GEtScreen.Form1 = GEtScreen.My.MyProject.Forms.Form1
+        f.Show()
+        Application.DoEvents()
+        Return f
+    End Function
+
+    Friend Sub Quit(ByVal f As Form)
+        For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+            If open IsNot f AndAlso open.Text <> "Google Earth" Then open.Close()
+        Next
+        f.Close()
+    End Sub
+
+    Friend Function Field(ByVal owner As Object, ByVal name As String) As Object
+        Return owner.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(owner)
+    End Function
+
+    Friend Function Invoke(ByVal owner As Object, ByVal name As String, ParamArray args() As Object) As Object
+        Return owner.GetType().GetMethod(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).Invoke(owner, args)
+    End Function
+
+    Friend Sub Click(ByVal owner As Object, ByVal name As String)
+        CType(Field(owner, name), Button).PerformClick()
+    End Sub
+
+    ' Types text into a box and leaves it, as a user tabbing on would.
+    Friend Sub Type(ByVal owner As Object, ByVal name As String, ByVal text As String)
+        Dim box As TextBox = Field(owner, name)
+        box.Text = text
+        owner.GetType().GetMethod(name & "_Leave", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(owner, {box, EventArgs.Empty})
+    End Sub
+
+    ' Runs the action and answers each message box it shows (the messages are returned); a file
+    ' dialog, when given, is answered with fileName and its open/save button.
+    Friend Function Answering(ByVal answer As DialogResult, ByVal action As Action, Optional ByVal dialog As FileDialog = Nothing, Optional ByVal fileName As String = "") As List(Of String)
+        Dim said As New List(Of String)
+        Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
+        Dim timer As New System.Windows.Forms.Timer With {.Interval = 50}
+        AddHandler timer.Tick, Sub()
+                                   For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
+                                       If open.GetType().Name = "MessageBoxForm" AndAlso open.Visible Then
+                                           said.Add(open.GetType().GetProperty("UIAMessage", flags).GetValue(open))
+                                           open.DialogResult = answer
+                                       End If
+                                   Next
+                                   If dialog IsNot Nothing AndAlso CType(GetType(CommonDialog).GetField("form", flags).GetValue(dialog), Form).Visible Then
+                                       CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = fileName
+                                       CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
+                                   End If
+                               End Sub
+        timer.Start()
+        Try
+            action()
+        Finally
+            timer.Stop()
+        End Try
+        Return said
+    End Function
+End Module
