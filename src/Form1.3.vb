@@ -7,7 +7,7 @@ Partial Public Class Form1
 
 #Region "截屏并拼图"
     Private Sub GetScreenPic(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim MyBmp, MyBmp1 As Bitmap
+        Dim MyBmp As Bitmap
         Dim ptX0 As Decimal = 0 '第m*n/3张图片中心点需要使用的纬度信息
         Dim ptY0 As Decimal = 0 '第m*n/3张图片中心点需要使用的经度信息
         Dim ptY00 As Integer = 0
@@ -315,22 +315,8 @@ Partial Public Class Form1
         Dim ptinstring2 As String = ptinstring '截屏拼图时最左上、右下、中心经纬度坐标信息【用于生成地图的 .map 文件】
         '以下为图片所附带的经纬度信息
         Dim gpson As Byte() = System.Text.Encoding.ASCII.GetBytes(ptinstring + vbNullChar) '将经纬度信息转化为可写入 JPEG 文件的二进制格式
-        If SetChk3 Then '二级选择菜单，设置是否需要透明通道
-            ' PropertyItem has no public constructor, so a small throwaway JPEG is saved and
-            ' reloaded to borrow an item (id 20624). Its Id, Type, Len and Value are then
-            ' overwritten.
-            MyBmp1 = New Bitmap(100, 100, PixelFormat.Format32bppRgb)
-        Else
-            MyBmp1 = New Bitmap(100, 100, PixelFormat.Format24bppRgb)
-        End If
-        MyBmp1.Save(PtscFile, Imaging.ImageFormat.Jpeg)
-        System.Threading.Thread.Sleep(iSleep)
         '将经纬度信息写入图片中 -- 开始
-        MyBmp1 = CType(Bitmap.FromFile(PtscFile), Bitmap)
-        Dim propItem As System.Drawing.Imaging.PropertyItem = MyBmp1.GetPropertyItem(20624)
-        ' Bitmap.FromFile keeps the file locked until disposed. Releasing it here lets the mosaic
-        ' be saved under the same path.
-        MyBmp1.Dispose()
+        Dim propItem As System.Drawing.Imaging.PropertyItem = NewPropertyItem()
         propItem.Id = 270 '270 = ImageDescription 相关信息参数
         propItem.Type = 2 '2 = ASCII String
         propItem.Len = gpson.Length
@@ -354,8 +340,7 @@ Partial Public Class Form1
                 Dim myEncoderParameter As EncoderParameter
                 myEncoderParameter = New EncoderParameter(myEncoder, CInt(SetQuality))
                 myEncoderParameters.Param(0) = myEncoderParameter
-                MyBmp.SetPropertyItem(propItem)
-                MyBmp.Save(PtscFile, encoderInfo, myEncoderParameters)
+                SaveJpeg(MyBmp, PtscFile, encoderInfo, myEncoderParameters, propItem)
             End If
         Catch ex As SystemException
             ifPtsc = False

@@ -10,7 +10,7 @@ Partial Public Class Form1
     ''' or into a .log file for BMP. With SetChk1 set, an OziExplorer .map file is also written.
     ''' </summary>
     Public Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim imgThumbnail, imgMemory As System.Drawing.Bitmap
+        Dim imgThumbnail As System.Drawing.Bitmap
 
         Dim x1 As Decimal = 0
         Dim y1 As Decimal = 0
@@ -337,23 +337,8 @@ Partial Public Class Form1
         ' EXIF ASCII (type 2) values end in a NUL byte, and Len below must count it.
         Dim bt() As Byte = System.Text.Encoding.ASCII.GetBytes(thecode & vbNullChar)
 
-        ' The 100x100 JPEG is saved and read back only to get a PropertyItem instance, which
-        ' cannot be constructed directly. Its id, type and value are overwritten. The file at
-        ' PtscFile is overwritten by the final save.
-        If SetChk3 Then
-            imgMemory = New Bitmap(100, 100, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
-        Else
-            imgMemory = New Bitmap(100, 100, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
-        End If
-        imgMemory.Save(PtscFile, System.Drawing.Imaging.ImageFormat.Jpeg)
-        System.Threading.Thread.Sleep(iSleep)
-
-        imgMemory = Drawing.Image.FromFile(PtscFile)
         '得到 属性集  
-        Dim sPropItem As System.Drawing.Imaging.PropertyItem = imgMemory.GetPropertyItem(20624)
-        ' Image.FromFile keeps the file locked until disposed. It must be released before the
-        ' stitched image is saved to the same path.
-        imgMemory.Dispose()
+        Dim sPropItem As System.Drawing.Imaging.PropertyItem = NewPropertyItem()
         '设置 ImageDescription 属性  
         sPropItem.Id = 270 ' ExifTagDescription
         '设置 类型  
@@ -379,8 +364,7 @@ Partial Public Class Form1
                 Dim myEncoderParameter As New System.Drawing.Imaging.EncoderParameter(myEncoder, CInt(SetQuality))
                 myEncoderParameters.Param(0) = myEncoderParameter
 
-                imgThumbnail.SetPropertyItem(sPropItem)
-                imgThumbnail.Save(PtscFile, encoderType, myEncoderParameters)
+                SaveJpeg(imgThumbnail, PtscFile, encoderType, myEncoderParameters, sPropItem)
             End If
         Catch ex As SystemException
             ' The steps below still run, but the final message reports the failure.

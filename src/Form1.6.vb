@@ -8,7 +8,6 @@ Partial Public Class Form1
     Public Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         Dim PtscBmp As Bitmap '拼图 Bitmap
-        Dim BkBmp As Bitmap
         Dim ImageCenterLon, ImageCenterLat, imageAllLT_Lon, imageAllLT_Lat, imageAllRB_Lon, imageAllRB_Lat, ImageLT_X, ImageLT_Y, ImageRB_X, ImageRB_Y As Decimal
         Dim ImageCenterX, ImageCenterY As Integer
         Dim ImageCenterLon2, ImageCenterLat2 As Decimal
@@ -347,22 +346,7 @@ Partial Public Class Form1
             ' ASCII encoding keeps only ASCII characters. The trailing NUL is part of the EXIF
             ' value.
             Dim bufferM As Byte() = System.Text.Encoding.ASCII.GetBytes(StrImageInfo + vbNullChar)
-            If SetChk3 Then '可处理
-                BkBmp = New Bitmap(100, 100, Imaging.PixelFormat.Format32bppRgb)
-            Else
-                BkBmp = New Bitmap(100, 100, Imaging.PixelFormat.Format24bppRgb)
-            End If
-            ' This placeholder JPEG is written to the chosen path only to get a property item. The
-            ' mosaic save below overwrites it in both the JPEG and the BMP branch.
-            BkBmp.Save(PtscFile, Imaging.ImageFormat.Jpeg)
-            Threading.Thread.Sleep(iSleep)
-            BkBmp = System.Drawing.Image.FromFile(PtscFile) '装载到图片中.
-            ' PropertyItem has no public constructor, so one is borrowed from a JPEG that GDI+ has
-            ' just written and is retagged below. GetPropertyItem throws if that tag is absent.
-            Dim objProperty As PropertyItem = BkBmp.GetPropertyItem(20624)
-            ' Image.FromFile keeps the file locked until it is disposed, so this must come before
-            ' PtscBmp is saved to the same path.
-            BkBmp.Dispose()
+            Dim objProperty As PropertyItem = NewPropertyItem()
             ' EXIF tag 270 is ImageDescription and type 2 is ASCII. bufferM already ends with the
             ' NUL that ASCII properties need.
             objProperty.Id = 270
@@ -390,8 +374,7 @@ Partial Public Class Form1
                     Dim myEncoderParameter As EncoderParameter
                     myEncoderParameter = New EncoderParameter(encoder, CInt(SetQuality))
                     myEncoderParameters.Param(0) = myEncoderParameter
-                    PtscBmp.SetPropertyItem(objProperty)
-                    PtscBmp.Save(PtscFile, ImgCodecInfo, myEncoderParameters) '.jpg
+                    SaveJpeg(PtscBmp, PtscFile, ImgCodecInfo, myEncoderParameters, objProperty) '.jpg
                 End If
             Catch ES As System.SystemException
                 ' The failure is only reported: ifPtsc = False changes the final status and keeps

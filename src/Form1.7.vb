@@ -39,7 +39,6 @@ Partial Public Class Form1
         '截屏模式
         Dim iPhotoM, iPhotoN, j1 As Integer
         Dim picbmp As Bitmap
-        Dim bmpTemp As Bitmap
 
         ' The grid is split into iPhotoM x iPhotoM mosaics of roughly adGrid captures each.
         ' Example: 40 x 30 = 1200 captures with adGrid 500 gives Sqrt(3.4) = 1.84, which CInt
@@ -193,19 +192,8 @@ Partial Public Class Form1
             Dim Hp1 As Integer = Int(ippP * ippN / 3)
             Dim PtscXX As String = strOne
 
-            If CBool(SetChk3) = True Then
-                bmpTemp = New Bitmap(100, 100, System.Drawing.Imaging.PixelFormat.Format32bppRgb)
-            Else
-                bmpTemp = New Bitmap(100, 100, System.Drawing.Imaging.PixelFormat.Format24bppRgb)
-            End If
-            bmpTemp.Save(startpath & "GETemp.jpg", System.Drawing.Imaging.ImageFormat.Jpeg)
-            Thread.Sleep(iSleep)
-            bmpTemp = Image.FromFile(startpath & "GETemp.jpg")
-            ' GDI+ offers no public constructor for PropertyItem, so one is borrowed from a
-            ' freshly saved JPEG and reused as the carrier for the coordinate text. The temporary
-            ' file stays locked until bmpTemp is disposed on the next line.
-            Dim obj1 As System.Drawing.Imaging.PropertyItem = bmpTemp.GetPropertyItem(20624)
-            bmpTemp.Dispose()
+            ' Reused as the carrier for the coordinate text of every mosaic.
+            Dim obj1 As System.Drawing.Imaging.PropertyItem = NewPropertyItem()
             ' 270 is the EXIF/TIFF ImageDescription tag and type 2 marks an ASCII value, so the
             ' string written later becomes the image description.
             obj1.Id = 270
@@ -439,8 +427,7 @@ Partial Public Class Form1
                             PtscXY = PtscFile & Format(iPic, "000") & ".jpg"
                             ' The same property item is overwritten with each mosaic's coordinates
                             ' before saving.
-                            picbmp.SetPropertyItem(obj1)
-                            picbmp.Save(PtscXY, bmpEncoder, myEncoderParameters)
+                            SaveJpeg(picbmp, PtscXY, bmpEncoder, myEncoderParameters, obj1)
                         End If
                     Catch ex As SystemException
                         ' A failed save does not stop the capture. Later mosaics are still

@@ -112,6 +112,7 @@ Partial Public Class Form1
 
         Me.StatusStrip1.Items.AddRange(New ToolStripItem() {Me.ToolStripStatusLabel1, Me.ToolStripProgressBar1, Me.ToolStripStatusLabel2})
         Me.StatusStrip1.Location = New Point(0, 678)
+        Me.StatusStrip1.AutoSize = False
         Me.StatusStrip1.Size = New Size(1000, 22)
         Me.ToolStripStatusLabel1.Text = "请点击 两点定位 ，选择左上角和右下角两点坐标定位截屏区域"
         Me.ToolStripProgressBar1.Size = New Size(150, 16)
@@ -392,9 +393,8 @@ Partial Public Class Form1
         Me.Timer1.Interval = 50
         AddHandler Me.Timer1.Tick, AddressOf Me.Timer1_Tick
         AddHandler Me.Timer2.Tick, AddressOf Me.Timer2_Tick
+        AddHandler Me.Shown, AddressOf Me.Form1_Resize
 
-        Me.AutoScaleDimensions = New SizeF(6.0!, 12.0!)
-        Me.AutoScaleMode = AutoScaleMode.Font
         Me.ClientSize = New Size(1000, 700)
         Me.Controls.Add(Me.SplitContainer2)
         Me.Controls.Add(Me.StatusStrip1)

@@ -120,8 +120,11 @@ Public Class Form5
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Me.Hide()
-        Form1.Button3_Click(sender, e)
-        Me.Close()
+        Try
+            Form1.Button3_Click(sender, e)
+        Finally
+            Me.Close()
+        End Try
     End Sub
 
     Private Sub Form5_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

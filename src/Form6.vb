@@ -130,12 +130,15 @@ Public Class Form6
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         Me.Hide()
-        If Form1.NearPos = 1 Then
-            Form1.Button2_Click(sender, e)
-        ElseIf Form1.NearPos = 2 Then
-            Form1.Button1_Click(sender, e)
-        End If
-        Me.Close()
+        Try
+            If Form1.NearPos = 1 Then
+                Form1.Button2_Click(sender, e)
+            ElseIf Form1.NearPos = 2 Then
+                Form1.Button1_Click(sender, e)
+            End If
+        Finally
+            Me.Close()
+        End Try
     End Sub
 
     Private Sub Form6_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed

@@ -10,7 +10,6 @@ Public Class StartTests
                    Assert.Equal(panel.ClientSize, view.Size)
                    Assert.EndsWith("(" & view.Width & "*" & view.Height & ")", f.Text)
                    Assert.Equal(0, f.khapp.GetLayersDatabases()(1).GetChildren()(1).Visibility)
-                   Ui.Quit(f)
                End Sub)
     End Sub
 End Class

@@ -28,6 +28,8 @@ Friend Module Ui
                             action()
                         Catch ex As Exception
                             failure = ex
+                        Finally
+                            Quit()
                         End Try
                     End Sub)
         If failure IsNot Nothing Then Throw New Exception(failure.Message, failure)
@@ -42,11 +44,13 @@ Friend Module Ui
         Return f
     End Function
 
-    Friend Sub Quit(ByVal f As Form)
+    ' Closes the program's forms, the main form last.
+    Friend Sub Quit()
+        Dim main As Form = Application.OpenForms.Cast(Of Form).FirstOrDefault(Function(f) TypeOf f Is GEtScreen.Form1)
         For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
-            If open IsNot f AndAlso open.Text <> "Google Earth" Then open.Close()
+            If open IsNot main AndAlso open.Text <> "Google Earth" Then open.Close()
         Next
-        f.Close()
+        If main IsNot Nothing Then main.Close()
     End Sub
 
     Friend Function Field(ByVal owner As Object, ByVal name As String) As Object
