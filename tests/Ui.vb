@@ -53,6 +53,13 @@ Friend Module Ui
         If main IsNot Nothing Then main.Close()
     End Sub
 
+    ' A new empty folder for the files a test saves.
+    Friend Function Folder() As String
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath(), "GEtScreen.Tests", Guid.NewGuid().ToString("N"))
+        IO.Directory.CreateDirectory(path)
+        Return path
+    End Function
+
     Friend Function Field(ByVal owner As Object, ByVal name As String) As Object
         Return owner.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(owner)
     End Function
@@ -78,6 +85,9 @@ Friend Module Ui
         Dim said As New List(Of String)
         Dim flags As BindingFlags = BindingFlags.Instance Or BindingFlags.NonPublic
         Dim timer As New System.Windows.Forms.Timer With {.Interval = 50}
+        Dim shownFor As Integer = 0
+        ' An empty folder spares the dialog's thumbnail thread, which Mono may deadlock on a quick answer.
+        If dialog IsNot Nothing Then dialog.InitialDirectory = IO.Path.GetDirectoryName(fileName)
         AddHandler timer.Tick, Sub()
                                    For Each open As Form In Application.OpenForms.Cast(Of Form).ToList()
                                        If open.GetType().Name = "MessageBoxForm" AndAlso open.Visible Then
@@ -85,7 +95,8 @@ Friend Module Ui
                                            open.DialogResult = answer
                                        End If
                                    Next
-                                   If dialog IsNot Nothing AndAlso CType(GetType(CommonDialog).GetField("form", flags).GetValue(dialog), Form).Visible Then
+                                   If dialog IsNot Nothing AndAlso CType(GetType(CommonDialog).GetField("form", flags).GetValue(dialog), Form).Visible Then shownFor += 1 Else shownFor = 0
+                                   If shownFor = 10 Then
                                        CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(dialog), ComboBox).Text = fileName
                                        CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(dialog), Button).PerformClick()
                                    End If
