@@ -1,9 +1,7 @@
 ' Job 10: adjacent capture through Form6, Form1.Button4_Click, Button1_Click and Button2_Click.
 Public Class AdjacentCaptureTests
     Private Shared Function Record(ByVal file As String) As Double()
-        Using mosaic As New Bitmap(file)
-            Return Text.Encoding.ASCII.GetString(mosaic.GetPropertyItem(270).Value).TrimEnd(ChrW(0)).Split(","c).Skip(1).Select(Function(v) CDbl(v)).ToArray()
-        End Using
+        Return Ui.Record(file).Skip(1).Select(Function(v) CDbl(v)).ToArray()
     End Function
 
     ' Writes a .bmp whose record, in the .log beside it, is "One," and the given fields.
@@ -81,11 +79,7 @@ Public Class AdjacentCaptureTests
                    Ui.Click(f, "Button8")
                    Check(f, "", 2)
                    Assert.Equal("文件不存在！", f.ToolStripStatusLabel1.Text)
-                   Dim plain As String = IO.Path.Combine(Ui.Folder(), "plain.jpg")
-                   Using picture As New Bitmap(8, 8)
-                       picture.Save(plain, Imaging.ImageFormat.Jpeg)
-                   End Using
-                   Check(f, plain, 2)
+                   Check(f, Ui.PlainJpeg(), 2)
                    Assert.Equal("未找到可用信息，无法进行测试", f.ToolStripStatusLabel1.Text)
                    Dim sizes As String = "," & f.rWidth & "," & f.rHeight & ",100,100,2,2,"
                    Assert.Equal({"经度超出范围或者接近不能正常截屏的180经度附近，请检查"}, Check(f, Earlier("178.9,40,1000" & sizes & "178.8,40.1,178.95,39.9,179,39.95"), 2))

@@ -1,11 +1,5 @@
 ' Job 9: grid capture through Form5 and Form1.Button3_Click.
 Public Class GridCaptureTests
-    Private Shared Function Record(ByVal file As String) As String()
-        Using mosaic As New Bitmap(file)
-            Return Text.Encoding.ASCII.GetString(mosaic.GetPropertyItem(270).Value).TrimEnd(ChrW(0)).Split(","c)
-        End Using
-    End Function
-
     <Fact>
     Public Sub GridCaptureSavesNumberedMosaicsThatTileTheFrame()
         Ui.Run(Sub()
@@ -26,7 +20,7 @@ Public Class GridCaptureTests
                    Dim dialog As SaveFileDialog = Ui.Field(f, "SaveFileDialog1")
                    Dim folder As String = Ui.Folder()
                    Ui.Answering(DialogResult.OK, Sub() grid.Button1.PerformClick(), dialog, IO.Path.Combine(folder, "grid.jpg"))
-                   Dim records = Enumerable.Range(1, 4).Select(Function(i) Record(IO.Path.Combine(folder, "grid00" & i & ".jpg"))).ToList()
+                   Dim records = Enumerable.Range(1, 4).Select(Function(i) Ui.Record(IO.Path.Combine(folder, "grid00" & i & ".jpg"))).ToList()
                    Assert.True(IO.File.Exists(IO.Path.Combine(folder, "grid004.map")))
                    ' Each mosaic holds 6 by 6 captures; neighbours meet without a gap (to a metre: the view's
                    ' span in longitude follows the latitude of each row).

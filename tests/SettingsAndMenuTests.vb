@@ -18,11 +18,7 @@ Public Class SettingsAndMenuTests
                    Assert.NotNull(info.PictureBox1.Image)
                    Assert.Contains("最左边经度：116.38", info.TextBox1.Text)
                    Assert.Contains("横向M：1" & vbCrLf, info.TextBox1.Text)
-                   Dim plain As String = IO.Path.Combine(Ui.Folder(), "plain.jpg")
-                   Using picture As New Bitmap(8, 8)
-                       picture.Save(plain, Imaging.ImageFormat.Jpeg)
-                   End Using
-                   info.Pict1 = plain
+                   info.Pict1 = Ui.PlainJpeg()
                    info.Button2_Click(f, EventArgs.Empty)
                    Assert.EndsWith("未找到可用的坐标信息", info.TextBox1.Text)
                End Sub)

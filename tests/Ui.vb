@@ -60,6 +60,22 @@ Friend Module Ui
         Return path
     End Function
 
+    ' The fields of a mosaic's record, read from its ImageDescription tag.
+    Friend Function Record(ByVal file As String) As String()
+        Using mosaic As New Bitmap(file)
+            Return Text.Encoding.ASCII.GetString(mosaic.GetPropertyItem(270).Value).TrimEnd(ChrW(0)).Split(","c)
+        End Using
+    End Function
+
+    ' A JPEG that carries no record.
+    Friend Function PlainJpeg() As String
+        Dim file As String = IO.Path.Combine(Folder(), "plain.jpg")
+        Using picture As New Bitmap(8, 8)
+            picture.Save(file, Imaging.ImageFormat.Jpeg)
+        End Using
+        Return file
+    End Function
+
     Friend Function Field(ByVal owner As Object, ByVal name As String) As Object
         Return owner.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.Public Or BindingFlags.NonPublic).GetValue(owner)
     End Function
