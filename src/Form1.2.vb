@@ -48,7 +48,7 @@ Partial Public Class Form1
         For Each layer1 In layers1
             If layer1.Name = "Terrain" Or layer1.Name = "地形" Then
                 ' Keep the earlier state so terrain is turned back on only if it was visible.
-                ifLayerControlOpen1 = layer1.Visibility > 0
+                ifLayerControlOpen1 = layer1.Visibility <> 0
                 layer1.Visibility = 0
                 Exit For
             End If

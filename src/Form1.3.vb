@@ -88,7 +88,7 @@ Partial Public Class Form1
         FAFs = CType(khapp.GetLayersDatabases().Item(1), IFeatureGE).GetChildren()
         For Each FAF In FAFs
             If CType(FAF, IFeatureGE).Name = "Terrain" Or CType(FAF, IFeatureGE).Name = "地形" Then
-                Terain = CType(FAF, IFeatureGE).Visibility > 0
+                Terain = CType(FAF, IFeatureGE).Visibility <> 0
                 CType(FAF, IFeatureGE).Visibility = 0
                 Exit For
             End If
@@ -141,6 +141,7 @@ Partial Public Class Form1
                     ToolStripStatusLabel2.Text = "    "
                     SplitContainer3.Enabled = True
                     MyBmp.Dispose()
+                    If Terain Then CType(FAF, IFeatureGE).Visibility = True
                     '显示出Place，否则会错过左键点击定位时的 <两点定位坐标定义> 和 <GEtSearchPlace> Place
                     FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
                     For Each faitt In FAFs
@@ -193,6 +194,7 @@ Partial Public Class Form1
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
                         MyBmp.Dispose()
+                        If Terain Then CType(FAF, IFeatureGE).Visibility = True
                         FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
                         For Each faitt In FAFs
                             If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
@@ -212,6 +214,7 @@ Partial Public Class Form1
                 ' only if Cut_Photo yields tiles of half the panel size.
                 Dim rect1 As New Rectangle(Bmp.Width * ct, Bmp.Height * ct0, Bmp.Width, Bmp.Height) '设置目的矩形大小区域
                 g.DrawImage(Bmp, rect1, rect0, GraphicsUnit.Pixel) '拼图,将Bmp区域的图像绘制到MyBmp区域，要求设置最后一个参数 为 GraphicsUnit.Pixel，单位为 “像素”
+                g.Dispose()
                 '以下为各种坐标的描述
                 If ptNum > 0 Then
                     If ptNum = pst1 Then '记录第m*n/3张图片的中心点经纬度坐标
@@ -256,6 +259,7 @@ Partial Public Class Form1
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
                             MyBmp.Dispose()
+                            If Terain Then CType(FAF, IFeatureGE).Visibility = True
                             FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
                             For Each faitt In FAFs
                                 If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
@@ -288,6 +292,7 @@ Partial Public Class Form1
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
                         MyBmp.Dispose()
+                        If Terain Then CType(FAF, IFeatureGE).Visibility = True
                         FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
                         For Each faitt In FAFs
                             If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
@@ -424,9 +429,13 @@ Partial Public Class Form1
             MapInfo = MapInfo + "IWH,Map Image Width/Height," + datainstring(ptinstring2, ",", 7) + "," + datainstring(ptinstring2, ",", 8) + vbCrLf
             '.map文件创建完毕，开始存盘
             Dim ptsmapfiles As IO.StreamWriter '存储坐标信息到 .map 文件
-            ptsmapfiles = New IO.StreamWriter(MapFile1, False, Encoding.GetEncoding(54936)) 'Chinese Simplified (GB18030)
-            ptsmapfiles.Write(MapInfo.ToString)
-            ptsmapfiles.Close()
+            Try
+                ptsmapfiles = New IO.StreamWriter(MapFile1, False, Encoding.GetEncoding(54936)) 'Chinese Simplified (GB18030)
+                ptsmapfiles.Write(MapInfo.ToString)
+                ptsmapfiles.Close()
+            Catch ex As SystemException
+                MsgBox("无法存盘 .map 文件：" + MapFile1, MsgBoxStyle.OkOnly, "提示")
+            End Try
         End If
         '恢复原来所在的经纬度
         khv.FocusPointLongitude = CDbl(ptX2)

@@ -61,11 +61,11 @@ Partial Public Class Form1
         Dim thecode As String = "Test2" & vbNullChar
 
         ' The terrain layer is hidden for the whole run. Ifvisible remembers whether it was on, so
-        ' only a layer that was visible is switched back on at the end.
+        ' only a layer that was visible is switched back on at the end or on a stop.
         SearchPlace = khapp.GetLayersDatabases()(1).GetChildren
         For Each oneprj In SearchPlace
             If oneprj.Name = "Terrain" Or oneprj.Name = "地形" Then
-                Ifvisible = (oneprj.Visibility > 0)
+                Ifvisible = (oneprj.Visibility <> 0)
                 oneprj.Visibility = 0
                 Exit For
             End If
@@ -116,9 +116,9 @@ Partial Public Class Form1
         ' Esc key handled while waiting.
         While khapp.StreamingProgressPercentage < 100
             Application.DoEvents()
-            ' Esc prompt: Ok restores the UI and the temporary places, frees the bitmap and
-            ' leaves. Cancel clears ifStop and keeps waiting. The same prompt is repeated at each
-            ' wait below.
+            ' Esc prompt: Ok restores the UI, the terrain and the temporary places, frees the
+            ' bitmap and leaves. Cancel clears ifStop and keeps waiting. The same prompt is
+            ' repeated at each wait below.
             If ifStop Then
                 If MsgBox("正在截屏中，是否停止截屏？", MsgBoxStyle.OkCancel, "提示") = MsgBoxResult.Ok Then
                     ToolStripProgressBar1.Visible = False
@@ -126,6 +126,7 @@ Partial Public Class Form1
                     ToolStripStatusLabel2.Text = "    "
                     SplitContainer3.Enabled = True
                     imgThumbnail.Dispose()
+                    If Ifvisible Then oneprj.Visibility = -1
                     SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                     For Each SearchPrj In SearchPlace
                         If SearchPrj.Name = "两点定位坐标定义" Or SearchPrj.Name = "GEtSearchPlace" Then
@@ -193,6 +194,7 @@ Partial Public Class Form1
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
                         imgThumbnail.Dispose()
+                        If Ifvisible Then oneprj.Visibility = -1
                         SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                         For Each SearchPrj In SearchPlace
                             If SearchPrj.Name = "两点定位坐标定义" Or SearchPrj.Name = "GEtSearchPlace" Then
@@ -214,6 +216,7 @@ Partial Public Class Form1
                 ' Bmp that is read.
                 Dim srcRect As Rectangle = New Rectangle(Bmp.Width * m1, Bmp.Height * n1, Bmp.Width, Bmp.Height)
                 tGraphics.DrawImage(Bmp, srcRect, DestRect, GraphicsUnit.Pixel)
+                tGraphics.Dispose()
 
                 If cpoint > 0 Then
                     If cpoint = xx Then
@@ -263,6 +266,7 @@ Partial Public Class Form1
                                 ToolStripStatusLabel2.Text = "    "
                                 SplitContainer3.Enabled = True
                                 imgThumbnail.Dispose()
+                                If Ifvisible Then oneprj.Visibility = -1
                                 SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                                 For Each SearchPrj In SearchPlace
                                     If SearchPrj.Name = "两点定位坐标定义" Or SearchPrj.Name = "GEtSearchPlace" Then
@@ -297,6 +301,7 @@ Partial Public Class Form1
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
                             imgThumbnail.Dispose()
+                            If Ifvisible Then oneprj.Visibility = -1
                             SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                             For Each SearchPrj In SearchPlace
                                 If SearchPrj.Name = "两点定位坐标定义" Or SearchPrj.Name = "GEtSearchPlace" Then
@@ -463,10 +468,14 @@ Partial Public Class Form1
 
             Dim sw As System.IO.StreamWriter
             ' Code page 54936 (GB18030) keeps Chinese file names in the file readable.
-            sw = New System.IO.StreamWriter(mapfile, False, System.Text.Encoding.GetEncoding(54936))
+            Try
+                sw = New System.IO.StreamWriter(mapfile, False, System.Text.Encoding.GetEncoding(54936))
 
-            sw.Write(oziFile.ToString)
-            sw.Close()
+                sw.Write(oziFile.ToString)
+                sw.Close()
+            Catch ex As SystemException
+                MsgBox("无法存盘 .map 文件：" & mapfile, MsgBoxStyle.OkOnly, "提示")
+            End Try
         End If
 
         ' Return the camera to the centre of the first view.

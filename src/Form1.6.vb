@@ -65,10 +65,10 @@ Partial Public Class Form1
             ''''''''''''''''''''''''''关闭地形'''''''''''''''''''''''''''''''''
 
             For Each TmpFeature In topFeatures  '遍历所有顶层Feature  
-                ' Remembers whether terrain was on, so the end of the run turns it back on only in
-                ' that case. Both layer names are matched and only the first match is used.
+                ' Remembers whether terrain was on, so the end of the run or a stop turns it back on
+                ' only in that case. Both layer names are matched and only the first match is used.
                 If TmpFeature.Name = "Terrain" Or TmpFeature.Name = "地形" Then
-                    ifTerrain = (TmpFeature.Visibility > 0)
+                    ifTerrain = (TmpFeature.Visibility <> 0)
                     TmpFeature.Visibility = 0
                     Exit For
                 End If
@@ -125,9 +125,11 @@ Partial Public Class Form1
                         ToolStripStatusLabel1.Text = "已停止截屏。如果需要重新截屏，请点击 开始截屏 进行自动截屏和拼图操作"
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
-                        ' Stopping disposes the mosaic and restores the temporary places. Any new
-                        ' exit path added after they are hidden needs the same restore.
+                        ' Stopping disposes the mosaic and restores the terrain and the temporary
+                        ' places. Any new exit path added after they are hidden needs the same
+                        ' restore.
                         PtscBmp.Dispose()
+                        If ifTerrain Then TmpFeature.Visibility = -1
 
                         ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                         ''*********************
@@ -195,6 +197,7 @@ Partial Public Class Form1
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
                             PtscBmp.Dispose()
+                            If ifTerrain Then TmpFeature.Visibility = -1
 
                             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                             ''*********************
@@ -220,6 +223,7 @@ Partial Public Class Form1
                     Dim dest1 As New Rectangle(Bmp.Width * j, Bmp.Height * i, Bmp.Width, Bmp.Height)
 
                     g.DrawImage(Bmp, dest1, dest, GraphicsUnit.Pixel)
+                    g.Dispose()
                     If ImageCenterOrder > 0 Then
                         If ImageCenterOrder = ImageCoordChk Then
                             ' Despite the name, this is the tile's top-left corner: left-edge
@@ -268,6 +272,7 @@ Partial Public Class Form1
                                 ToolStripStatusLabel2.Text = "    "
                                 SplitContainer3.Enabled = True
                                 PtscBmp.Dispose()
+                                If ifTerrain Then TmpFeature.Visibility = -1
 
                                 ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                                 ''*********************
@@ -309,6 +314,7 @@ Partial Public Class Form1
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
                             PtscBmp.Dispose()
+                            If ifTerrain Then TmpFeature.Visibility = -1
 
                             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
                             ''*********************
@@ -461,9 +467,13 @@ Partial Public Class Form1
                 MapData1 = MapData1 + "IWH,Map Image Width/Height," + datainstring(MDataInfoAll, ",", 7) + "," + datainstring(MDataInfoAll, ",", 8) + vbNewLine
                 ' Code page 54936 is used rather than ASCII, so non-ASCII characters in the file
                 ' name lines are kept.
-                Dim Appendstream1 As New StreamWriter(MapFileName, False, System.Text.Encoding.GetEncoding(54936))
-                Appendstream1.Write(MapData1.ToString)
-                Appendstream1.Close()
+                Try
+                    Dim Appendstream1 As New StreamWriter(MapFileName, False, System.Text.Encoding.GetEncoding(54936))
+                    Appendstream1.Write(MapData1.ToString)
+                    Appendstream1.Close()
+                Catch ES As System.SystemException
+                    MsgBox("无法存盘 .map 文件：" + MapFileName, MsgBoxStyle.OkOnly, "提示")
+                End Try
             End If
 
             ' Returns the camera to the first tile's centre.

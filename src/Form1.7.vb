@@ -112,9 +112,9 @@ Partial Public Class Form1
             objFeaturecoll = khapp.GetLayersDatabases().Item(1).GetChildren()
             For Each subFeat In objFeaturecoll
                 If subFeat.Name = "Terrain" Or subFeat.Name = "地形" Then
-                    ' Terrain visibility is remembered so it is switched back on at the end only
-                    ' if it was on before.
-                    ifTerrainBJ = subFeat.Visibility > 0
+                    ' Terrain visibility is remembered so it is switched back on at the end or on a
+                    ' stop only if it was on before.
+                    ifTerrainBJ = subFeat.Visibility <> 0
                     subFeat.Visibility = False
                     Exit For
                 End If
@@ -171,6 +171,7 @@ Partial Public Class Form1
                         SplitContainer3.Enabled = True
 
                         picbmp.Dispose()
+                        If ifTerrainBJ Then subFeat.Visibility = True
                         objFeaturecoll = khapp.GetTemporaryPlaces.GetChildren
                         For Each subFeat1 In objFeaturecoll
                             If subFeat1.Name = "两点定位坐标定义" Or subFeat1.Name = "GEtSearchPlace" Then
@@ -265,6 +266,7 @@ Partial Public Class Form1
                                     SplitContainer3.Enabled = True
 
                                     picbmp.Dispose()
+                                    If ifTerrainBJ Then subFeat.Visibility = True
                                     objFeaturecoll = khapp.GetTemporaryPlaces.GetChildren
                                     For Each subFeat1 In objFeaturecoll
                                         If subFeat1.Name = "两点定位坐标定义" Or subFeat1.Name = "GEtSearchPlace" Then
@@ -285,6 +287,7 @@ Partial Public Class Form1
                             ' jTop times tile height.
                             Dim toRectangle As New Rectangle(Bmp.Width * iLeft, Bmp.Height * jTop, Bmp.Width, Bmp.Height)
                             G.DrawImage(Bmp, toRectangle, fromRectangle, GraphicsUnit.Pixel)
+                            G.Dispose()
                             If Hp1 > 0 Then
                                 If Hp1 = iCount Then
                                     ' The longitude of the left edge and the latitude of the top
@@ -330,6 +333,7 @@ Partial Public Class Form1
                                         SplitContainer3.Enabled = True
 
                                         picbmp.Dispose()
+                                        If ifTerrainBJ Then subFeat.Visibility = True
                                         objFeaturecoll = khapp.GetTemporaryPlaces.GetChildren
                                         For Each subFeat1 In objFeaturecoll
                                             If subFeat1.Name = "两点定位坐标定义" Or subFeat1.Name = "GEtSearchPlace" Then
@@ -372,6 +376,7 @@ Partial Public Class Form1
                                     SplitContainer3.Enabled = True
 
                                     picbmp.Dispose()
+                                    If ifTerrainBJ Then subFeat.Visibility = True
                                     objFeaturecoll = khapp.GetTemporaryPlaces.GetChildren
                                     For Each subFeat1 In objFeaturecoll
                                         If subFeat1.Name = "两点定位坐标定义" Or subFeat1.Name = "GEtSearchPlace" Then
@@ -530,9 +535,13 @@ Partial Public Class Form1
 
                         ' Code page 54936 is GB18030, so Chinese characters in the image path
                         ' survive in the file.
-                        Dim sWrite As New StreamWriter(pic_Name2, False, System.Text.Encoding.GetEncoding(54936))
-                        sWrite.Write(CopyRight.ToString)
-                        sWrite.Close()
+                        Try
+                            Dim sWrite As New StreamWriter(pic_Name2, False, System.Text.Encoding.GetEncoding(54936))
+                            sWrite.Write(CopyRight.ToString)
+                            sWrite.Close()
+                        Catch ex As SystemException
+                            MsgBox("无法存盘 .map 文件：" & pic_Name2, , "提示")
+                        End Try
                     End If
                     If jTop = ippN - 1 Then
                         latitude_end = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Latitude, "###0.0000000000000"))
@@ -557,6 +566,7 @@ Partial Public Class Form1
                 khapp.SetCamera(khv, 5)
                 Thread.Sleep(iSleep)
             Next
+            picbmp.Dispose()
 
             ' Return the camera to the start point, and show the terrain again only if it was
             ' visible before capture began.

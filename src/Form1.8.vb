@@ -37,11 +37,14 @@ Partial Public Class Form1
     Private Sub CaptureScreen()
         Dim myGraphics As Graphics = Me.CreateGraphics() '创建新画布
         Dim s As Size = Panel1.Size '获取另一页面的尺寸
+        If memoryImage IsNot Nothing Then memoryImage.Dispose()
         memoryImage = New Bitmap(s.Width, s.Height, myGraphics) '创建新位图
         Dim memoryGraphics As Graphics = Graphics.FromImage(memoryImage) '根据原画布创建复制新画布
         ' CopyFromScreen reads whatever pixels are on screen, so pPoint must be the screen
         ' position of Panel1's top-left corner and the panel must not be covered.
         memoryGraphics.CopyFromScreen(pPoint.X, pPoint.Y, 0, 0, s) '复制原界面的内容至新画布
+        memoryGraphics.Dispose()
+        myGraphics.Dispose()
     End Sub
     Private Function ConvertTime(ByVal TimeI As Integer) As String
         ' 3725 seconds gives 1 hour, 2 minutes and 5 seconds. Minutes are always shown once hours
@@ -67,6 +70,7 @@ Partial Public Class Form1
             h = memoryImage.Height / 2
             hx = memoryImage.Width / 4 - 1
             hy = memoryImage.Height / 4 - 1
+            If Bmp IsNot Nothing Then Bmp.Dispose()
             ' SetChk3 is a String and If converts it to Boolean. A value that does not convert
             ' throws, and the Catch below reports it.
             If SetChk3 Then
@@ -79,6 +83,7 @@ Partial Public Class Form1
             Dim rcSource As Rectangle = New Rectangle(hx, hy, w, h)
             Dim rcDest As Rectangle = New Rectangle(0, 0, w, h)
             g.DrawImage(memoryImage, rcDest, rcSource, GraphicsUnit.Pixel)
+            g.Dispose()
         Catch ex As Exception
             MsgBox(ex.ToString)
         End Try
@@ -317,6 +322,8 @@ Partial Public Class Form1
                 Exists = False
                 ToolStripStatusLabel1.Text = "未找到可用信息，无法进行测试"
                 Exit Sub
+            Finally
+                bmp1.Dispose()
             End Try
             If Exists = False Or IsNothing(itemB1) Then
                 Exists = False
@@ -349,6 +356,7 @@ Partial Public Class Form1
                     ToolStripStatusLabel1.Text = "文件太大，打开出现错误，无法进行测试"
                     Exit Sub
                 End Try
+                bmp1.Dispose()
                 Dim strLibA As IO.StreamReader
                 strLibA = New System.IO.StreamReader(objFile & ".log")
                 strLibO = strLibA.ReadLine()

@@ -316,7 +316,7 @@ Partial Public Class Form1
                 If My.Computer.FileSystem.FileExists(GEtemp) Then My.Computer.FileSystem.DeleteFile(GEtemp)
                 If My.Computer.FileSystem.FileExists(startpath & "GETemp.jpg") Then My.Computer.FileSystem.DeleteFile(startpath & "GETemp.jpg")
             Catch
-                Me.Close()
+                ' The form is closing already; a file that can't be deleted is left behind.
             End Try
         End If
     End Sub
@@ -350,7 +350,7 @@ Partial Public Class Form1
         Dim fc As New EARTHLib.FeatureCollectionGE
         fc = khapp.GetLayersDatabases.Item(1).GetChildren
         ' Saves whether terrain was on, then hides it; FormClosing restores it.
-        ifTerrain = fc.Item(1).Visibility > 0
+        ifTerrain = fc.Item(1).Visibility <> 0
         fc.Item(1).Visibility = 0
         GetHWght()
         ' hMain is hidden, then minimized (2); Form1_Resize minimizes it again on every resize.

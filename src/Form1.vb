@@ -248,8 +248,7 @@ Partial Public Class Form1
     End Sub
     ''' <summary>
     ''' Validates the two corner boxes, rounds the coordinates, stores them in lon1/la1/lon2/la2 and
-    ''' enables the next step. Any failed check exits before the fields change, so they keep their
-    ''' last accepted values.
+    ''' enables the next step. Any failed check leaves the fields at their last accepted values.
     ''' </summary>
     Private Sub inputCoordinate()
         ' Both boxes must hold text after trimming. Whitespace-only input is treated the same as
@@ -285,7 +284,8 @@ Partial Public Class Form1
         End If
         ' Rounds to 13 decimal places before storing as Decimal. For example,
         ' "35.20625612345678912" is stored as 35.2062561234568. Every later comparison and
-        ' calculation uses these rounded values.
+        ' calculation uses these rounded values. A pair refused below puts the earlier pair back.
+        Dim oldLon1 As Decimal = lon1, oldLa1 As Decimal = la1, oldLon2 As Decimal = lon2, oldLa2 As Decimal = la2
         lon1 = CDec(Format(CDec(newLon1), "###0.0000000000000"))
         la1 = CDec(Format(CDec(newLa1), "###0.0000000000000"))
         lon2 = CDec(Format(CDec(newLon2), "###0.0000000000000"))
@@ -294,11 +294,13 @@ Partial Public Class Form1
         ' rejected as the same point. A zero-width or zero-height rectangle is not caught here,
         ' because both coordinates must match.
         If lon1 = lon2 And la1 = la2 Then
+            lon1 = oldLon1 : la1 = oldLa1 : lon2 = oldLon2 : la2 = oldLa2
             MsgBox("截图区域不能是同一个点，请重新输入", , "提示")
             Exit Sub
         End If
         ' Any negative result from LeftRight() stops here, so CalMandN never runs on such a pair.
         If LeftRight() < 0 Then
+            lon1 = oldLon1 : la1 = oldLa1 : lon2 = oldLon2 : la2 = oldLa2
             MsgBox("由于截图方式复杂，不支持在南北极附近或横跨180经度截图，请重新输入", , "提示")
             Exit Sub
         End If

@@ -42,8 +42,12 @@ Public Class AdjacentCaptureTests
                        Check(f, first, side.Radio)
                        Assert.True(dialog.Button1.Enabled)
                        Dim name As String = IO.Path.Combine(folder, "side" & side.Radio & ".jpg")
+                       ' Terrain that was on (-1) is on again after the capture.
+                       Dim terrain = f.khapp.GetLayersDatabases()(1).GetChildren()(1)
+                       terrain.Visibility = -1
                        Ui.Answering(DialogResult.OK, Sub() dialog.Button1.PerformClick(), CType(Ui.Field(f, "SaveFileDialog1"), SaveFileDialog), name)
                        Assert.True(f.SplitContainer3.Enabled)
+                       Assert.Equal(-1, terrain.Visibility)
                        Dim neighbour() As Double = Record(name)
                        Assert.Equal(edges(side.Edge), neighbour(side.Meets), 0.0001)
                        Assert.Equal(edges(side.Same), neighbour(side.Same), 0.0001)

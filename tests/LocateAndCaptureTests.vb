@@ -64,6 +64,16 @@ Public Class LocateAndCaptureTests
                    box2.Text = " "
                    Ui.Click(f, "Button17")
                    Assert.Equal("左上角或者右下角两点坐标不得为空", f.ToolStripStatusLabel1.Text)
+                   ' After an accepted pair, a refused one leaves the accepted corners in place.
+                   box2.Text = "39.92,116.38"
+                   box6.Text = "39.9,116.41"
+                   Ui.Click(f, "Button17")
+                   For Each i As Integer In {0, 4}
+                       box2.Text = cases(i, 0)
+                       box6.Text = cases(i, 1)
+                       Ui.Answering(DialogResult.OK, Sub() Ui.Click(f, "Button17"))
+                       Assert.Equal({39.92D, 39.9D, 116.38D, 116.41D}, {f.la1, f.la2, f.lon1, f.lon2})
+                   Next
                End Sub)
     End Sub
 
@@ -179,7 +189,7 @@ Public Class LocateAndCaptureTests
                    Dim panel As Panel = Ui.Field(f, "Panel1")
                    Ui.Click(f, "Button14")
                    Assert.True(CType(Ui.Field(f, "Button15"), Button).Enabled)
-                   Assert.Equal(1, Place(f).Visibility)
+                   Assert.Equal(-1, Place(f).Visibility)
                    Assert.Equal(0, f.khapp.GetLayersDatabases()(1).GetChildren()(1).Visibility)
                    Assert.Equal("C:\39.9200-116.3800.jpg", f.PtscFile)
                    Dim record As String
@@ -215,6 +225,16 @@ Public Class LocateAndCaptureTests
                    Assert.Equal("Point01,xy," & fields(4) / 4 & "," & fields(5) / 4 & ",in, deg, 39, " & (CDec(fields(2)) - 39) * 60 & ",N, 116, " & (CDec(fields(1)) - 116) * 60 & ",E, grid,   ,           ,           , ", map(9))
                    Assert.StartsWith("Point02,xy,0," & panel.Height \ 2 & ",in, deg, 39, ", map(10))
                    Assert.Equal(30, map.Count(Function(l) l.StartsWith("Point")))
+                   ' A .map that can't be written is reported, and the capture still ends.
+                   IO.File.Delete("F:\39.9200-116.3800.map")
+                   IO.Directory.CreateDirectory("F:\39.9200-116.3800.map")
+                   Try
+                       Assert.Equal({"无法存盘 .map 文件：F:\39.9200-116.3800.map"}, Ui.Answering(DialogResult.OK, Sub() Ui.Click(f, "Button14")))
+                       Assert.True(f.SplitContainer3.Enabled)
+                       Assert.StartsWith("C:\39.9200-116.3800.jpg 截屏和拼图已完成", f.ToolStripStatusLabel1.Text)
+                   Finally
+                       IO.Directory.Delete("F:\39.9200-116.3800.map")
+                   End Try
                End Sub)
     End Sub
 
@@ -237,7 +257,7 @@ Public Class LocateAndCaptureTests
                    Assert.Equal({"正在截屏中，是否停止截屏？"}, Ui.Answering(DialogResult.OK, Sub() Ui.Click(f, "Button14")))
                    Assert.StartsWith("已停止截屏", f.ToolStripStatusLabel1.Text)
                    Assert.True(f.SplitContainer3.Enabled)
-                   Assert.Equal(1, Place(f).Visibility)
+                   Assert.Equal(-1, Place(f).Visibility)
                    Assert.False(IO.File.Exists("C:\39.9200-116.3800.jpg"))
                End Sub)
     End Sub

@@ -147,8 +147,12 @@ Public Class SettingsAndMenuTests
                    Menu(f, 15).PerformClick()
                    Assert.True(f.IsDisposed)
                    Assert.Equal(f.hMain, CInt(view.Parent.Handle))
-                   Assert.Equal(1, f.khapp.GetLayersDatabases()(1).GetChildren()(1).Visibility)
+                   Assert.Equal(-1, f.khapp.GetLayersDatabases()(1).GetChildren()(1).Visibility)
                    Assert.False(IO.File.Exists(Application.StartupPath & "\GETemp.kml"))
+                   ' The next start takes that -1 for visible, so closing shows the terrain again.
+                   f = Ui.Start()
+                   Menu(f, 15).PerformClick()
+                   Assert.Equal(-1, f.khapp.GetLayersDatabases()(1).GetChildren()(1).Visibility)
                    f = Ui.Start()
                    Dim main As Form = Control.FromHandle(New IntPtr(f.hMain))
                    Menu(f, 16).PerformClick()

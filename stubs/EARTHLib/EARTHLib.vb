@@ -154,7 +154,8 @@ End Interface
 Public Class FeatureGE
     Implements IFeatureGE
     Friend FeatureName As String = ""
-    Friend Visible As Boolean = True
+    ' Reads back the value it was given, such as -1 for True; 0 is hidden.
+    Friend Visible As Integer = 1
     Friend ReadOnly Children As New FeatureCollectionGE
     Friend Source As String = ""
     Friend Shapes As New List(Of PointF())
@@ -167,10 +168,10 @@ Public Class FeatureGE
 
     Public Property Visibility As Integer Implements IFeatureGE.Visibility
         Get
-            Return If(Visible, 1, 0)
+            Return Visible
         End Get
         Set(ByVal value As Integer)
-            Visible = value <> 0
+            Visible = value
             Earth.View.Invalidate()
         End Set
     End Property

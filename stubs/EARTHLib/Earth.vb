@@ -35,7 +35,7 @@ Friend Module Earth
             TemporaryPlaces.Children.Items.Add(place)
         End If
         place.FeatureName = Regex.Match(text, "<name>(.*?)</name>").Groups(1).Value
-        place.Visible = True
+        place.Visible = 1
         place.Shapes.Clear()
         For Each block As Match In Regex.Matches(text, "<coordinates>(.*?)</coordinates>", RegexOptions.Singleline)
             Dim shape As New List(Of PointF)
@@ -122,7 +122,7 @@ Friend Class RenderView
         End Using
         Using placePen As New Pen(Color.Red, 2)
             For Each place As FeatureGE In Earth.TemporaryPlaces.Children
-                If Not place.Visible Then Continue For
+                If place.Visible = 0 Then Continue For
                 For Each shape As PointF() In place.Shapes
                     Dim points() As PointF = Array.ConvertAll(shape, Function(p) ToScreen(p.X, p.Y, span))
                     If points.Length = 1 Then
