@@ -68,8 +68,9 @@ Partial Public Class Form1
         Dim PtscPath As String = ""
         Dim PtscName As String = ""
         Dim PtscResult As Integer = 0
-        PtscPath = TextBox2.Text
-        ' TextBox2 must contain a comma. Otherwise IndexOf returns -1 and Substring(0, -1) throws.
+        ' The accepted top-left corner, as TextBox2 shows it after locating. The box itself may hold
+        ' a refused or half-typed pair, which getShortOne can't shorten.
+        PtscPath = CStr(la1) + "," + CStr(lon1)
         PtscResult = PtscPath.IndexOf(",")
         PtscName = getShortOne(PtscPath.Substring(0, PtscResult)) + "-" + getShortOne(PtscPath.Substring(PtscResult + 1))
         PtscFile = "C:\" + PtscName + ".jpg" '暂存文件

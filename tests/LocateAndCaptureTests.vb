@@ -64,16 +64,17 @@ Public Class LocateAndCaptureTests
                    box2.Text = " "
                    Ui.Click(f, "Button17")
                    Assert.Equal("左上角或者右下角两点坐标不得为空", f.ToolStripStatusLabel1.Text)
-                   ' After an accepted pair, a refused one leaves the accepted corners in place.
-                   box2.Text = "39.92,116.38"
-                   box6.Text = "39.9,116.41"
-                   Ui.Click(f, "Button17")
+                   ' After an accepted pair, a refused one leaves the accepted corners in place, and they
+                   ' are what is captured.
+                   Locate(f, "39.92,116.38", "39.918,116.382")
                    For Each i As Integer In {0, 4}
                        box2.Text = cases(i, 0)
                        box6.Text = cases(i, 1)
                        Ui.Answering(DialogResult.OK, Sub() Ui.Click(f, "Button17"))
-                       Assert.Equal({39.92D, 39.9D, 116.38D, 116.41D}, {f.la1, f.la2, f.lon1, f.lon2})
+                       Assert.Equal({39.92D, 39.918D, 116.38D, 116.382D}, {f.la1, f.la2, f.lon1, f.lon2})
                    Next
+                   Ui.Click(f, "Button14")
+                   Assert.Equal("C:\39.9200-116.3800.jpg", f.PtscFile)
                End Sub)
     End Sub
 
