@@ -1,4 +1,4 @@
-' Job 10: adjacent capture through Form6, Form1.Button4_Click, Button1_Click and Button2_Click.
+' Adjacent capture through Form6, Form1.Button4_Click, Button1_Click and Button2_Click.
 Public Class AdjacentCaptureTests
     Private Shared Function Record(ByVal file As String) As Double()
         Return Ui.Record(file).Skip(1).Select(Function(v) CDbl(v)).ToArray()

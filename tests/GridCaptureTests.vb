@@ -1,4 +1,4 @@
-' Job 9: grid capture through Form5 and Form1.Button3_Click.
+' Grid capture through Form5 and Form1.Button3_Click.
 Public Class GridCaptureTests
     <Fact>
     Public Sub GridCaptureSavesNumberedMosaicsThatTileTheFrame()

@@ -1,6 +1,6 @@
 Imports System.Drawing.Imaging
 
-' Jobs 2 to 8: locate an area, adjust it, calculate the tiles and capture one mosaic.
+' Locate an area, adjust it, calculate the tiles and capture one mosaic.
 Public Class LocateAndCaptureTests
     Friend Shared Function Place(ByVal f As GEtScreen.Form1) As EARTHLib.FeatureGE
         Return f.khapp.GetTemporaryPlaces().GetChildren().FirstOrDefault(Function(p) p.Name = "两点定位坐标定义")

@@ -1,4 +1,4 @@
-' The rules that the jobs rest on: field splitting, degree-minute text, distances, times and the
+' The rules that the program rests on: field splitting, degree-minute text, distances, times and the
 ' ordering of the corners.
 Public Class RuleTests
     <Fact>

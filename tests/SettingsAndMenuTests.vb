@@ -1,4 +1,4 @@
-' Jobs 11 to 16: mosaic info, settings kept in Config.ini, the about box, the menus and Form7.
+' Mosaic info, settings kept in Config.ini, the about box, the menus and Form7.
 Public Class SettingsAndMenuTests
     Private Shared ReadOnly Config As String = Application.StartupPath & "\Config.ini"
 
