@@ -54,10 +54,10 @@ Partial Public Class Form1
         ifStop = False
         ifPtsc = True
 
-        Dim SearchPlace As FeatureCollectionGE = New FeatureCollectionGEClass()
-        Dim oneprj As FeatureGE = New FeatureGEClass()
+        Dim SearchPlace As FeatureCollectionGE
+        Dim oneprj As FeatureGE
         Dim Ifvisible As Boolean = False
-        Dim SearchPrj As FeatureGE = New FeatureGEClass()
+        Dim SearchPrj As FeatureGE
         Dim thecode As String = "Test2" & vbNullChar
 
         ' The terrain layer is hidden for the whole run. Ifvisible remembers whether it was on, so

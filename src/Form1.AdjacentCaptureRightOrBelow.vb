@@ -54,10 +54,10 @@ Partial Public Class Form1
             ifStop = False '是否停止截屏
             ifPtsc = True
 
-            Dim topFeatures As New EARTHLib.FeatureCollectionGE
-            Dim TmpFeature As New EARTHLib.FeatureGE
+            Dim topFeatures As EARTHLib.FeatureCollectionGE
+            Dim TmpFeature As EARTHLib.FeatureGE
             Dim ifTerrain As Boolean = False
-            Dim KHTmpFeature As New EARTHLib.FeatureGE
+            Dim KHTmpFeature As EARTHLib.FeatureGE
             Dim StrImageInfo As String = "Test2" & vbNullChar
             topFeatures = khapp.GetLayersDatabases.Item(1).GetChildren   '获取数据库树  
 

@@ -102,10 +102,10 @@ Partial Public Class Form1
             Dim myDate1 As Date = DateTime.Now
             ifStop = False
             ifPtsc = True
-            Dim objFeaturecoll As EARTHLib.FeatureCollectionGE = New EARTHLib.FeatureCollectionGEClass
-            Dim subFeat As EARTHLib.FeatureGE = New EARTHLib.FeatureGEClass
+            Dim objFeaturecoll As EARTHLib.FeatureCollectionGE
+            Dim subFeat As EARTHLib.FeatureGE
             Dim ifTerrainBJ As Boolean = False
-            Dim subFeat1 As EARTHLib.FeatureGE = New EARTHLib.FeatureGEClass
+            Dim subFeat1 As EARTHLib.FeatureGE
             Dim strOne As String = ""
 
             '隐藏Terrain地形图

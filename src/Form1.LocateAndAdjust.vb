@@ -38,8 +38,8 @@ Partial Public Class Form1
         adLonRatio = 0.0
         adLaRatio = 0.0
 
-        Dim myFeatureColl As New FeatureCollectionGE               '以下三段代码显示两点定位GE操作面板。
-        Dim myFeature As New FeatureGE
+        Dim myFeatureColl As FeatureCollectionGE               '以下三段代码显示两点定位GE操作面板。
+        Dim myFeature As FeatureGE
         myFeatureColl = khapp.GetTemporaryPlaces.GetChildren
         ' Only the first temporary place with this name has its Visibility set to 0.
         For Each myFeature In myFeatureColl

@@ -174,7 +174,7 @@ Partial Public Class Form1
                 ' gives (600 - 400) / 800 * 2 = 0.5.
                 x0 = (apoint.X - Panel1.Width / 2) / Panel1.Width * 2
                 y0 = (Panel1.Height / 2 - apoint.Y) / Panel1.Height * 2
-                Dim startpoint As PointOnTerrainGE = New PointOnTerrainGEClass
+                Dim startpoint As PointOnTerrainGE
                 startpoint = khapp.GetPointOnTerrainFromScreenCoords(x0, y0)
                 ' The count is raised before it is tested, so the first right press gives 1 and
                 ' the second gives 2. Any later press only resets the cursor.
@@ -275,7 +275,7 @@ Partial Public Class Form1
 
     Private Sub ToolStripMenuItem16_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ifQuitGE = True
-        Dim fc As FeatureCollectionGE = New FeatureCollectionGEClass
+        Dim fc As FeatureCollectionGE
         fc = khapp.GetLayersDatabases.Item(1).GetChildren
         ' Layer visibility is set from ifTerrain before quitting: -1 when it is True, otherwise 1.
         fc.Item(1).Visibility = If(ifTerrain = True, -1, 1)

@@ -80,25 +80,25 @@ Partial Public Class Form1
         ifStop = False
         ifPtsc = True
         '-----------------------------下面是关闭地形和临时Place显示的程序
-        Dim FAFs As EARTHLib.FeatureCollectionGE = New EARTHLib.FeatureCollectionGE
-        Dim FAF As EARTHLib.FeatureGE = New EARTHLib.FeatureGE
+        Dim FAFs As EARTHLib.FeatureCollectionGE
+        Dim FAF As EARTHLib.FeatureGE
         Dim Terain As Boolean = False
-        Dim faitt As EARTHLib.FeatureGE = New EARTHLib.FeatureGE
+        Dim faitt As EARTHLib.FeatureGE
         Dim ptinstring As String = "Test2" + vbNullChar
         '关闭地形图层
-        FAFs = CType(khapp.GetLayersDatabases().Item(1), IFeatureGE).GetChildren()
+        FAFs = khapp.GetLayersDatabases().Item(1).GetChildren()
         For Each FAF In FAFs
-            If CType(FAF, IFeatureGE).Name = "Terrain" Or CType(FAF, IFeatureGE).Name = "地形" Then
-                Terain = CType(FAF, IFeatureGE).Visibility <> 0
-                CType(FAF, IFeatureGE).Visibility = 0
+            If FAF.Name = "Terrain" Or FAF.Name = "地形" Then
+                Terain = FAF.Visibility <> 0
+                FAF.Visibility = 0
                 Exit For
             End If
         Next
         '隐藏已有的 <两点定位坐标定义> 和 <GEtSearchPlace> Place
-        FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+        FAFs = khapp.GetTemporaryPlaces().GetChildren
         For Each faitt In FAFs
-            If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                CType(faitt, IFeatureGE).Visibility = False
+            If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                faitt.Visibility = False
             End If
         Next
         System.Threading.Thread.Sleep(iSleep)
@@ -142,12 +142,12 @@ Partial Public Class Form1
                     ToolStripStatusLabel2.Text = "    "
                     SplitContainer3.Enabled = True
                     MyBmp.Dispose()
-                    If Terain Then CType(FAF, IFeatureGE).Visibility = True
+                    If Terain Then FAF.Visibility = True
                     '显示出Place，否则会错过左键点击定位时的 <两点定位坐标定义> 和 <GEtSearchPlace> Place
-                    FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+                    FAFs = khapp.GetTemporaryPlaces().GetChildren
                     For Each faitt In FAFs
-                        If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                            CType(faitt, IFeatureGE).Visibility = True
+                        If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                            faitt.Visibility = True
                         End If
                     Next
                     Exit Sub
@@ -159,12 +159,12 @@ Partial Public Class Form1
         System.Threading.Thread.Sleep(iSleep)
         ' Rounding to 13 places and holding the results as Decimal keeps the repeated additions of
         ' step spans free of binary drift.
-        px1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000")) '每次新的截屏都重新进行定位
-        px2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-        py1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
-        py2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
-        fchangX = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-        fchangY = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
+        px1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")) '每次新的截屏都重新进行定位
+        px2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0).Longitude, "###0.0000000000000"))
+        py1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+        py2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5).Latitude, "###0.0000000000000"))
+        fchangX = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Longitude, "###0.0000000000000"))
+        fchangY = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Latitude, "###0.0000000000000"))
         ' This first tile center is also where each row restarts and where the view is returned at
         ' the end.
         ptX2 = fchangX        '记录第一张图片的中心点经纬度坐标，写入 .map 配置文件使用
@@ -195,11 +195,11 @@ Partial Public Class Form1
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
                         MyBmp.Dispose()
-                        If Terain Then CType(FAF, IFeatureGE).Visibility = True
-                        FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+                        If Terain Then FAF.Visibility = True
+                        FAFs = khapp.GetTemporaryPlaces().GetChildren
                         For Each faitt In FAFs
-                            If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                                CType(faitt, IFeatureGE).Visibility = True
+                            If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                                faitt.Visibility = True
                             End If
                         Next
                         Exit Sub
@@ -222,13 +222,13 @@ Partial Public Class Form1
                         ' Despite the names, ptY0 holds the longitude of the left sample and ptX0
                         ' the latitude of the top sample. Both are paired with this tile's
                         ' top-left pixel stored below.
-                        ptY0 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-                        ptX0 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
+                        ptY0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                        ptX0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
                         ptX00 = Bmp.Width * ct   '记录该图片的左上角像素值
                         ptY00 = Bmp.Height * ct0   '记录该图片的左上角像素值
                     ElseIf ptNum * 2 = pst1 Then '记录第2m*n/3张图片的中心点经纬度坐标
-                        ptY1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-                        ptX1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
+                        ptY1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                        ptX1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
                         ptX11 = Bmp.Width * ct   '记录该图片的左上角像素值
                         ptY11 = Bmp.Height * ct0   '记录该图片的左上角像素值
                     End If
@@ -245,9 +245,9 @@ Partial Public Class Form1
                 ' afresh at every tile. Example: center 116.40 with samples at 116.39 and 116.41
                 ' gives a next center of 116.42. Latitude stays at fchangY so the whole row keeps
                 ' one latitude.
-                px1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000")) 'Get longitude value
-                px2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-                fchangX = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
+                px1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")) 'Get longitude value
+                px2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0).Longitude, "###0.0000000000000"))
+                fchangX = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Longitude, "###0.0000000000000"))
                 khv.FocusPointLongitude = CDbl(fchangX + px2 - px1)  '移动到下一个中心点
                 khv.FocusPointLatitude = CDbl(fchangY)
                 khapp.SetCamera(khv, 5.0F) ' 设置视图
@@ -260,11 +260,11 @@ Partial Public Class Form1
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
                             MyBmp.Dispose()
-                            If Terain Then CType(FAF, IFeatureGE).Visibility = True
-                            FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+                            If Terain Then FAF.Visibility = True
+                            FAFs = khapp.GetTemporaryPlaces().GetChildren
                             For Each faitt In FAFs
-                                If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                                    CType(faitt, IFeatureGE).Visibility = True
+                                If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                                    faitt.Visibility = True
                                 End If
                             Next
                             Exit Sub
@@ -293,11 +293,11 @@ Partial Public Class Form1
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
                         MyBmp.Dispose()
-                        If Terain Then CType(FAF, IFeatureGE).Visibility = True
-                        FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+                        If Terain Then FAF.Visibility = True
+                        FAFs = khapp.GetTemporaryPlaces().GetChildren
                         For Each faitt In FAFs
-                            If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                                CType(faitt, IFeatureGE).Visibility = True
+                            If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                                faitt.Visibility = True
                             End If
                         Next
                         Exit Sub
@@ -307,15 +307,15 @@ Partial Public Class Form1
                 End If
             End While
             System.Threading.Thread.Sleep(iSleep)
-            py1 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
-            py2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
+            py1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+            py2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5).Latitude, "###0.0000000000000"))
         Next ct0
         ' The loops leave the camera on the last, bottom-right tile, so px2 and py2 give the right
         ' and bottom bounds (fields 13 and 14). The center gives fields 15 and 16.
-        fchangX = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000")) '记录最后一张图片的中心点经纬度坐标
-        fchangY = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, 0), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
-        px2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0), IPointOnTerrainGE).Longitude, "###0.0000000000000"))
-        py2 = CDec(Format(CType(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5), IPointOnTerrainGE).Latitude, "###0.0000000000000"))
+        fchangX = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Longitude, "###0.0000000000000")) '记录最后一张图片的中心点经纬度坐标
+        fchangY = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0).Latitude, "###0.0000000000000"))
+        px2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0.5, 0).Longitude, "###0.0000000000000"))
+        py2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5).Latitude, "###0.0000000000000"))
         ptinstring = ptinstring + "," + CStr(px2) + "," + CStr(py2) + "," + CStr(fchangX) + "," + CStr(fchangY)
         '以下为 .map 文件需要录入的信息
         Dim ptinstring2 As String = ptinstring '截屏拼图时最左上、右下、中心经纬度坐标信息【用于生成地图的 .map 文件】
@@ -443,20 +443,20 @@ Partial Public Class Form1
         khv.FocusPointLatitude = CDbl(ptY2)
         khapp.SetCamera(khv, 5.0F) ' 设置视图
         If Terain = True Then '还原地形图层
-            FAFs = CType(khapp.GetLayersDatabases().Item(1), IFeatureGE).GetChildren()
+            FAFs = khapp.GetLayersDatabases().Item(1).GetChildren()
             For Each FAF In FAFs
-                If CType(FAF, IFeatureGE).Name = "Terrain" Or CType(FAF, IFeatureGE).Name = "地形" Then
-                    CType(FAF, IFeatureGE).Visibility = True
+                If FAF.Name = "Terrain" Or FAF.Name = "地形" Then
+                    FAF.Visibility = True
                     Exit For
                 End If
             Next
         End If
         ToolStripProgressBar1.Visible = False
         '-----------------------------下面是恢复显示Place的程序
-        FAFs = CType(khapp.GetTemporaryPlaces(), IFeatureGE).GetChildren
+        FAFs = khapp.GetTemporaryPlaces().GetChildren
         For Each faitt In FAFs
-            If CType(faitt, IFeatureGE).Name = "两点定位坐标定义" Or CType(faitt, IFeatureGE).Name = "GEtSearchPlace" Then
-                CType(faitt, IFeatureGE).Visibility = True
+            If faitt.Name = "两点定位坐标定义" Or faitt.Name = "GEtSearchPlace" Then
+                faitt.Visibility = True
             End If
         Next
         Dim tE0 As DateTime = System.DateTime.Now()

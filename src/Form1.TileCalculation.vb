@@ -41,8 +41,8 @@ Partial Public Class Form1
         End If
 
         '关闭地形。
-        Dim layers1 As New FeatureCollectionGE
-        Dim layer1 As New FeatureGE
+        Dim layers1 As FeatureCollectionGE
+        Dim layer1 As FeatureGE
         Dim ifLayerControlOpen1 As Boolean = False
         layers1 = khapp.GetLayersDatabases.Item(1).GetChildren
         For Each layer1 In layers1

@@ -301,7 +301,7 @@ Partial Public Class Form1
     Private Sub Form1_FormClosing(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosingEventArgs) Handles Me.FormClosing
         ' Cleanup runs only when ifQuitGE is False.
         If ifQuitGE = False Then
-            Dim fc As New EARTHLib.FeatureCollectionGE
+            Dim fc As EARTHLib.FeatureCollectionGE
             fc = khapp.GetLayersDatabases.Item(1).GetChildren
             ' Restores the terrain visibility saved at load.
             fc.Item(1).Visibility = ifTerrain
@@ -347,7 +347,7 @@ Partial Public Class Form1
         NearX = rWidth
         NearY = rHeight
         'deal with UI
-        Dim fc As New EARTHLib.FeatureCollectionGE
+        Dim fc As EARTHLib.FeatureCollectionGE
         fc = khapp.GetLayersDatabases.Item(1).GetChildren
         ' Saves whether terrain was on, then hides it; FormClosing restores it.
         ifTerrain = fc.Item(1).Visibility <> 0
