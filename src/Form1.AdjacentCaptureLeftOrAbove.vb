@@ -10,7 +10,7 @@ Partial Public Class Form1
     ''' or into a .log file for BMP. With SetChk1 set, an OziExplorer .map file is also written.
     ''' </summary>
     Public Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim imgThumbnail As System.Drawing.Bitmap
+        Dim PtscBmp As System.Drawing.Bitmap
 
         Dim x1 As Decimal = 0
         Dim y1 As Decimal = 0
@@ -34,9 +34,9 @@ Partial Public Class Form1
                 ' The stitched size is half the panel per tile. For example, a 1000x600 panel with
                 ' M=4 and N=3 gives 2000x900. Large grids make the Bitmap constructor throw, and
                 ' the Catch below handles that before the camera is moved.
-                imgThumbnail = New Bitmap(CInt(Panel1.Width * M / 2), CInt(Panel1.Height * N / 2), System.Drawing.Imaging.PixelFormat.Format32bppRgb)
+                PtscBmp = New Bitmap(CInt(Panel1.Width * M / 2), CInt(Panel1.Height * N / 2), System.Drawing.Imaging.PixelFormat.Format32bppRgb)
             Else
-                imgThumbnail = New Bitmap(CInt(Panel1.Width * M / 2), CInt(Panel1.Height * N / 2), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
+                PtscBmp = New Bitmap(CInt(Panel1.Width * M / 2), CInt(Panel1.Height * N / 2), System.Drawing.Imaging.PixelFormat.Format24bppRgb)
             End If
         Catch
             MsgBox("单个拼图文件尺寸过大，请缩小横、纵数量后重新截屏，" & vbCr & "或者采用 网格截图 进行更大区域的截图", MsgBoxStyle.OkOnly, "提示")
@@ -46,7 +46,7 @@ Partial Public Class Form1
         End Try
         PtscFile = SaveFileDialog1.FileName
 
-        Dim pserial As Integer = 0
+        Dim pRemain As Integer = 0
         Dim pStart As Date = Date.Now
 
         ' Clear any Esc pressed earlier so the run does not stop at once. ifPtsc is the success
@@ -125,7 +125,7 @@ Partial Public Class Form1
                     ToolStripStatusLabel1.Text = "已停止截屏。如果需要重新截屏，请点击 开始截屏 进行自动截屏和拼图操作"
                     ToolStripStatusLabel2.Text = "    "
                     SplitContainer3.Enabled = True
-                    imgThumbnail.Dispose()
+                    PtscBmp.Dispose()
                     If Ifvisible Then oneprj.Visibility = -1
                     SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                     For Each SearchPrj In SearchPlace
@@ -193,7 +193,7 @@ Partial Public Class Form1
                         ToolStripStatusLabel1.Text = "已停止截屏。如果需要重新截屏，请点击 开始截屏 进行自动截屏和拼图操作"
                         ToolStripStatusLabel2.Text = "    "
                         SplitContainer3.Enabled = True
-                        imgThumbnail.Dispose()
+                        PtscBmp.Dispose()
                         If Ifvisible Then oneprj.Visibility = -1
                         SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                         For Each SearchPrj In SearchPlace
@@ -209,13 +209,11 @@ Partial Public Class Form1
 
                 CaptureScreen()
                 Cut_Photo()
-                Dim tGraphics As Graphics = Graphics.FromImage(imgThumbnail)
-                Dim DestRect As New System.Drawing.Rectangle(0, 0, Bmp.Width, Bmp.Height)
-                ' This overload is DrawImage(image, destRect, srcRect, unit). So srcRect is where
-                ' the tile lands, at (Bmp.Width*m1, Bmp.Height*n1), and DestRect is the part of
-                ' Bmp that is read.
-                Dim srcRect As Rectangle = New Rectangle(Bmp.Width * m1, Bmp.Height * n1, Bmp.Width, Bmp.Height)
-                tGraphics.DrawImage(Bmp, srcRect, DestRect, GraphicsUnit.Pixel)
+                Dim tGraphics As Graphics = Graphics.FromImage(PtscBmp)
+                Dim srcRect As New System.Drawing.Rectangle(0, 0, Bmp.Width, Bmp.Height)
+                ' The tile lands at (Bmp.Width*m1, Bmp.Height*n1).
+                Dim destRect As Rectangle = New Rectangle(Bmp.Width * m1, Bmp.Height * n1, Bmp.Width, Bmp.Height)
+                tGraphics.DrawImage(Bmp, destRect, srcRect, GraphicsUnit.Pixel)
                 tGraphics.Dispose()
 
                 If cpoint > 0 Then
@@ -235,11 +233,11 @@ Partial Public Class Form1
                 End If
 
                 '显示大概的截屏完成时间，用时秒为单位
-                Dim pServer As Date = Date.Now
+                Dim pNow As Date = Date.Now
                 ' This is elapsed*M*N/xx minus elapsed, plus 1. For example, 3 of 12 tiles done in
                 ' 30 s gives 30*12/3 - 30 + 1 = 91 seconds left.
-                pserial = ((DateDiff(DateInterval.Second, pStart, pServer) * M * N / xx) + DateDiff(DateInterval.Second, pServer, pStart)) + 1
-                ToolStripStatusLabel2.Text = "(预计剩余时间 " & ConvertTime(pserial) & ")"
+                pRemain = ((DateDiff(DateInterval.Second, pStart, pNow) * M * N / xx) + DateDiff(DateInterval.Second, pNow, pStart)) + 1
+                ToolStripStatusLabel2.Text = "(预计剩余时间 " & ConvertTime(pRemain) & ")"
 
                 ' No move after the last column. The next row resets the longitude to startlon
                 ' anyway.
@@ -265,7 +263,7 @@ Partial Public Class Form1
                                 ToolStripStatusLabel1.Text = "已停止截屏。如果需要重新截屏，请点击 开始截屏 进行自动截屏和拼图操作"
                                 ToolStripStatusLabel2.Text = "    "
                                 SplitContainer3.Enabled = True
-                                imgThumbnail.Dispose()
+                                PtscBmp.Dispose()
                                 If Ifvisible Then oneprj.Visibility = -1
                                 SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                                 For Each SearchPrj In SearchPlace
@@ -300,7 +298,7 @@ Partial Public Class Form1
                             ToolStripStatusLabel1.Text = "已停止截屏。如果需要重新截屏，请点击 开始截屏 进行自动截屏和拼图操作"
                             ToolStripStatusLabel2.Text = "    "
                             SplitContainer3.Enabled = True
-                            imgThumbnail.Dispose()
+                            PtscBmp.Dispose()
                             If Ifvisible Then oneprj.Visibility = -1
                             SearchPlace = khapp.GetTemporaryPlaces.GetChildren
                             For Each SearchPrj In SearchPlace
@@ -356,7 +354,7 @@ Partial Public Class Form1
             ' BMP carries no EXIF tags, so the same string goes to a .log file next to it,
             ' followed by the header line.
             If LCase(Strings.Right(PtscFile, 4)) = ".bmp" Then
-                imgThumbnail.Save(PtscFile, System.Drawing.Imaging.ImageFormat.Bmp)
+                PtscBmp.Save(PtscFile, System.Drawing.Imaging.ImageFormat.Bmp)
                 Dim sw As System.IO.StreamWriter
                 sw = New System.IO.StreamWriter(PtscFile & ".log")
                 thecode = thecode & vbCrLf & tmpstr & vbCrLf
@@ -369,14 +367,14 @@ Partial Public Class Form1
                 Dim myEncoderParameter As New System.Drawing.Imaging.EncoderParameter(myEncoder, CInt(SetQuality))
                 myEncoderParameters.Param(0) = myEncoderParameter
 
-                SaveJpeg(imgThumbnail, PtscFile, encoderType, myEncoderParameters, sPropItem)
+                SaveJpeg(PtscBmp, PtscFile, encoderType, myEncoderParameters, sPropItem)
             End If
         Catch ex As SystemException
             ' The steps below still run, but the final message reports the failure.
             ifPtsc = False
             MsgBox("无法存盘拼图图片文件，请检查该文件是否被其他程序打开", MsgBoxStyle.OkOnly, "提示")
         Finally
-            imgThumbnail.Dispose()
+            PtscBmp.Dispose()
         End Try
 
         memoryImage.Dispose()
@@ -456,9 +454,9 @@ Partial Public Class Form1
 
             ' Distance per pixel along the bottom edge, in Point2Distance's unit. For example,
             ' 2000 over 1000 pixels gives 2.
-            Dim kk As Decimal = Point2Distance(datainstring(pdata, ",", 13), datainstring(pdata, ",", 14), datainstring(pdata, ",", 11), datainstring(pdata, ",", 14)) / datainstring(pdata, ",", 7)
+            Dim metresPerPixel As Decimal = Point2Distance(datainstring(pdata, ",", 13), datainstring(pdata, ",", 14), datainstring(pdata, ",", 11), datainstring(pdata, ",", 14)) / datainstring(pdata, ",", 7)
 
-            oziFile = oziFile & "MM1B," & Format(kk, "#######0.0000000000000") & vbCrLf
+            oziFile = oziFile & "MM1B," & Format(metresPerPixel, "#######0.0000000000000") & vbCrLf
             oziFile = oziFile & "LL Grid Setup" & vbCrLf
             oziFile = oziFile & "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" & vbCrLf
             oziFile = oziFile & "Other Grid Setup" & vbCrLf

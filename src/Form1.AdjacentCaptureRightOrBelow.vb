@@ -8,10 +8,10 @@ Partial Public Class Form1
     Public Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         Dim PtscBmp As Bitmap '拼图 Bitmap
-        Dim ImageCenterLon, ImageCenterLat, imageAllLT_Lon, imageAllLT_Lat, imageAllRB_Lon, imageAllRB_Lat, ImageLT_X, ImageLT_Y, ImageRB_X, ImageRB_Y As Decimal
-        Dim ImageCenterX, ImageCenterY As Integer
-        Dim ImageCenterLon2, ImageCenterLat2 As Decimal
-        Dim ImageCenterX2, ImageCenterY2 As Integer
+        Dim ImageCornerLon, ImageCornerLat, imageAllLT_Lon, imageAllLT_Lat, imageAllRB_Lon, imageAllRB_Lat, ImageLT_X, ImageLT_Y, ImageRB_X, ImageRB_Y As Decimal
+        Dim ImageCornerX, ImageCornerY As Integer
+        Dim ImageCornerLon2, ImageCornerLat2 As Decimal
+        Dim ImageCornerX2, ImageCornerY2 As Integer
 
         Dim New_M As Integer = NearM
         Dim New_N As Integer = NearN
@@ -162,8 +162,8 @@ Partial Public Class Form1
             ImageLT_Y = ImageRB_Y
             ' -999 means no reference tiles were recorded, and the .map then falls back to the
             ' mosaic's corners.
-            ImageCenterX = -999
-            ImageCenterX2 = -999
+            ImageCornerX = -999
+            ImageCornerX2 = -999
             Dim ImageCenterOrder As Integer
             ' Tiles are numbered 1 to M×N in row order, and reference points are taken at tiles k
             ' and 2k, where k = Int(M×N/3). For example, M=3 and N=2 give k=2, so tiles 2 and 4.
@@ -181,14 +181,14 @@ Partial Public Class Form1
 
             ' Late-bound count of tiles done, 1-based once incremented. It is reused later as the
             ' Point number and for elapsed seconds.
-            Dim ImageCoordChk As Object = 0
+            Dim ImageCount As Object = 0
             ''''******
             For i = 0 To New_N - 1
                 For j = 0 To New_M - 1
                     ''''''''''''''''''''''''''''''''  对每一小幅图片......
-                    ImageCoordChk += 1
+                    ImageCount += 1
 
-                    ToolStripProgressBar1.Value = ImageCoordChk
+                    ToolStripProgressBar1.Value = ImageCount
                     System.Windows.Forms.Application.DoEvents()
                     If ifStop Then
                         If MsgBox("正在截屏中，是否停止截屏？", MsgBoxStyle.OkCancel, "提示") = MsgBoxResult.Ok Then
@@ -219,25 +219,24 @@ Partial Public Class Form1
                     Cut_Photo()
                     '把截图 Bmp 绘制到拼图上
                     Dim g As Graphics = Graphics.FromImage(PtscBmp)
-                    Dim dest As New Rectangle(0, 0, Bmp.Width, Bmp.Height)
-                    Dim dest1 As New Rectangle(Bmp.Width * j, Bmp.Height * i, Bmp.Width, Bmp.Height)
+                    Dim srcRect As New Rectangle(0, 0, Bmp.Width, Bmp.Height)
+                    Dim destRect As New Rectangle(Bmp.Width * j, Bmp.Height * i, Bmp.Width, Bmp.Height)
 
-                    g.DrawImage(Bmp, dest1, dest, GraphicsUnit.Pixel)
+                    g.DrawImage(Bmp, destRect, srcRect, GraphicsUnit.Pixel)
                     g.Dispose()
                     If ImageCenterOrder > 0 Then
-                        If ImageCenterOrder = ImageCoordChk Then
-                            ' Despite the name, this is the tile's top-left corner: left-edge
-                            ' longitude and top-edge latitude, paired with the tile's top-left
-                            ' pixel stored next.
-                            ImageCenterLon = Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")
-                            ImageCenterLat = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000")
-                            ImageCenterX = Bmp.Width * j
-                            ImageCenterY = Bmp.Height * i
-                        ElseIf ImageCenterOrder * 2 = ImageCoordChk Then
-                            ImageCenterLon2 = Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")
-                            ImageCenterLat2 = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000")
-                            ImageCenterX2 = Bmp.Width * j
-                            ImageCenterY2 = Bmp.Height * i
+                        If ImageCenterOrder = ImageCount Then
+                            ' The left-edge longitude and top-edge latitude give the tile's top-left
+                            ' corner, paired with its top-left pixel stored next.
+                            ImageCornerLon = Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")
+                            ImageCornerLat = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000")
+                            ImageCornerX = Bmp.Width * j
+                            ImageCornerY = Bmp.Height * i
+                        ElseIf ImageCenterOrder * 2 = ImageCount Then
+                            ImageCornerLon2 = Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000")
+                            ImageCornerLat2 = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000")
+                            ImageCornerX2 = Bmp.Width * j
+                            ImageCornerY2 = Bmp.Height * i
                         End If
                     End If
 
@@ -246,7 +245,7 @@ Partial Public Class Form1
                     ' Remaining time is elapsed × (M×N / done − 1) + 1, because the second
                     ' DateDiff is the elapsed time negated. For example, 20 s for 4 of 12 tiles
                     ' gives 41 s.
-                    ss1 = CInt(DateDiff(DateInterval.Second, PromptTime1, PromptTime2) * New_M * New_N / ImageCoordChk + DateDiff(DateInterval.Second, PromptTime2, PromptTime1) + 1)
+                    ss1 = CInt(DateDiff(DateInterval.Second, PromptTime1, PromptTime2) * New_M * New_N / ImageCount + DateDiff(DateInterval.Second, PromptTime2, PromptTime1) + 1)
                     ToolStripStatusLabel2.Text = "(预计剩余时间 " + ConvertTime(ss1) + ")"
                     ' The camera is not moved after the last column; the row step below moves it
                     ' instead.
@@ -427,14 +426,14 @@ Partial Public Class Form1
                 ' When reference tiles were recorded, Point02 and Point03 are their top-left
                 ' corners. Otherwise they are the mosaic's top-left (0,0) and bottom-right (width,
                 ' height).
-                If ImageCenterX <> -999 Then
-                    InputStr = CStr(ImageCenterLat)
-                    MapData1 = MapData1 + "Point02,xy," + CStr(ImageCenterX) + "," + CStr(ImageCenterY) + ",in, deg, " + MapChange(InputStr, "la") + ", "
-                    InputStr = CStr(ImageCenterLon)
+                If ImageCornerX <> -999 Then
+                    InputStr = CStr(ImageCornerLat)
+                    MapData1 = MapData1 + "Point02,xy," + CStr(ImageCornerX) + "," + CStr(ImageCornerY) + ",in, deg, " + MapChange(InputStr, "la") + ", "
+                    InputStr = CStr(ImageCornerLon)
                     MapData1 = MapData1 + MapChange(InputStr, "lon") + ", grid,   ,           ,           , " + vbNewLine
-                    InputStr = CStr(ImageCenterLat2)
-                    MapData1 = MapData1 + "Point03,xy," + CStr(ImageCenterX2) + "," + CStr(ImageCenterY2) + ",in, deg, " + MapChange(InputStr, "la") + ", "
-                    InputStr = CStr(ImageCenterLon2)
+                    InputStr = CStr(ImageCornerLat2)
+                    MapData1 = MapData1 + "Point03,xy," + CStr(ImageCornerX2) + "," + CStr(ImageCornerY2) + ",in, deg, " + MapChange(InputStr, "la") + ", "
+                    InputStr = CStr(ImageCornerLon2)
                     MapData1 = MapData1 + MapChange(InputStr, "lon") + ", grid,   ,           ,           , " + vbNewLine
                 Else
                     InputStr = datainstring(MDataInfoAll, ",", 12)
@@ -451,8 +450,8 @@ Partial Public Class Form1
 
                 ' There are always 30 Point lines; unused ones stay blank to keep the fixed
                 ' layout.
-                For ImageCoordChk = 4 To 30 '角点为 Point 01,02,03，所以从第4个点开始
-                    MapData1 = MapData1 + "Point" + Format(ImageCoordChk, "00") + ",xy,     ,     ,in, deg,    ,        ,,    ,        ,, grid,   ,           ,           , " + vbNewLine
+                For ImageCount = 4 To 30 '角点为 Point 01,02,03，所以从第4个点开始
+                    MapData1 = MapData1 + "Point" + Format(ImageCount, "00") + ",xy,     ,     ,in, deg,    ,        ,,    ,        ,, grid,   ,           ,           , " + vbNewLine
                 Next
                 ' MMPXY 1 to 4 are the image corners clockwise from top-left. MMPLL 1 to 4 must
                 ' give the same corners' longitude and latitude in the same order.
@@ -462,8 +461,8 @@ Partial Public Class Form1
                 MapData1 = MapData1 + "MMPLL,3, " + datainstring(MDataInfoAll, ",", 13) + ", " + datainstring(MDataInfoAll, ",", 14) + vbNewLine + "MMPLL,4, " + datainstring(MDataInfoAll, ",", 11) + ", " + datainstring(MDataInfoAll, ",", 14) + vbNewLine
                 ' Per-pixel scale is the bottom edge's length from Point2Distance divided by the
                 ' mosaic width in pixels. For example, 3000 over 1500 px gives 2.
-                Dim Mapper1 As Decimal = Point2Distance(datainstring(MDataInfoAll, ",", 13), datainstring(MDataInfoAll, ",", 14), datainstring(MDataInfoAll, ",", 11), datainstring(MDataInfoAll, ",", 14)) / datainstring(MDataInfoAll, ",", 7)
-                MapData1 = MapData1 + "MM1B," + Format(Mapper1, "#######0.0000000000000") + vbNewLine + "LL Grid Setup" + vbNewLine + "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" + vbNewLine + "Other Grid Setup" + vbNewLine + "GRGRID,No,No Grid,Yes,255,16711680,No Labels,0,16777215,8,1,Yes,No,No,x" + vbNewLine + "MOP,Map Open Position,0,0" + vbNewLine
+                Dim metresPerPixel As Decimal = Point2Distance(datainstring(MDataInfoAll, ",", 13), datainstring(MDataInfoAll, ",", 14), datainstring(MDataInfoAll, ",", 11), datainstring(MDataInfoAll, ",", 14)) / datainstring(MDataInfoAll, ",", 7)
+                MapData1 = MapData1 + "MM1B," + Format(metresPerPixel, "#######0.0000000000000") + vbNewLine + "LL Grid Setup" + vbNewLine + "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" + vbNewLine + "Other Grid Setup" + vbNewLine + "GRGRID,No,No Grid,Yes,255,16711680,No Labels,0,16777215,8,1,Yes,No,No,x" + vbNewLine + "MOP,Map Open Position,0,0" + vbNewLine
                 MapData1 = MapData1 + "IWH,Map Image Width/Height," + datainstring(MDataInfoAll, ",", 7) + "," + datainstring(MDataInfoAll, ",", 8) + vbNewLine
                 ' Code page 54936 is used rather than ASCII, so non-ASCII characters in the file
                 ' name lines are kept.
@@ -504,10 +503,10 @@ Partial Public Class Form1
             ''''''''''''''''''''''''''''''''''''''''''''''''''''''''''
 
             Dim PromptTime3 As DateTime = DateTime.Now
-            ' ImageCoordChk now holds the total elapsed seconds.
-            ImageCoordChk = DateDiff(DateInterval.Second, PromptTime1, PromptTime3)
+            ' ImageCount now holds the total elapsed seconds.
+            ImageCount = DateDiff(DateInterval.Second, PromptTime1, PromptTime3)
 
-            Dim TimeStr As String = ConvertTime(ImageCoordChk)
+            Dim TimeStr As String = ConvertTime(ImageCount)
 
             ToolStripStatusLabel2.Text = "    "
 

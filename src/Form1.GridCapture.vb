@@ -523,9 +523,9 @@ Partial Public Class Form1
 
                         ' MM1B is the ground distance per pixel, measured along the bottom edge
                         ' from the right longitude to the left and divided by the image width.
-                        Dim zxcv As Decimal = Point2Distance(CDec(datainstring(PtscXX, ",", 13)), CDec(datainstring(PtscXX, ",", 14)), CDec(datainstring(PtscXX, ",", 11)), CDec(datainstring(PtscXX, ",", 14))) / CDbl(datainstring(PtscXX, ",", 7))
+                        Dim metresPerPixel As Decimal = Point2Distance(CDec(datainstring(PtscXX, ",", 13)), CDec(datainstring(PtscXX, ",", 14)), CDec(datainstring(PtscXX, ",", 11)), CDec(datainstring(PtscXX, ",", 14))) / CDbl(datainstring(PtscXX, ",", 7))
 
-                        CopyRight = CopyRight & "MM1B," & Format(zxcv, "#######0.0000000000000") & vbCrLf _
+                        CopyRight = CopyRight & "MM1B," & Format(metresPerPixel, "#######0.0000000000000") & vbCrLf _
                                     & "LL Grid Setup" & vbCrLf _
                                     & "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" & vbCrLf _
                                     & "Other Grid Setup" & vbCrLf _

@@ -8,11 +8,11 @@ Partial Public Class Form1
 #Region "截屏并拼图"
     Private Sub GetScreenPic(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim MyBmp As Bitmap
-        Dim ptX0 As Decimal = 0 '第m*n/3张图片中心点需要使用的纬度信息
-        Dim ptY0 As Decimal = 0 '第m*n/3张图片中心点需要使用的经度信息
+        Dim ptY0 As Decimal = 0 '第m*n/3张图片中心点需要使用的纬度信息
+        Dim ptX0 As Decimal = 0 '第m*n/3张图片中心点需要使用的经度信息
         Dim ptY00 As Integer = 0
-        Dim ptX1 As Decimal = 0 '第2m*n/3张图片中心点需要使用的纬度信息
-        Dim ptY1 As Decimal = 0 '第2m*n/3张图片中心点需要使用的经度信息
+        Dim ptY1 As Decimal = 0 '第2m*n/3张图片中心点需要使用的纬度信息
+        Dim ptX1 As Decimal = 0 '第2m*n/3张图片中心点需要使用的经度信息
         Dim ptY11 As Integer = 0
         '<ifCal> 增加了输入值不能为字符型或者0的判断
         If ifCal = False Then
@@ -31,13 +31,12 @@ Partial Public Class Form1
         End If
         '增加图片大于800张的提示
         If tX * tY > 800 Then
-            ' Style 3 is Yes/No/Cancel. No carries on with capture, but the 2000 limit below still
-            ' applies.
-            Dim tX9 As Integer = MsgBox("单张截屏拼图数量大于800张，建议采用 网格截图 进行更大区域的截图，确认？", 3, "提示")
-            If tX9 = vbCancel Then
+            ' No carries on with capture, but the 2000 limit below still applies.
+            Dim answer As Integer = MsgBox("单张截屏拼图数量大于800张，建议采用 网格截图 进行更大区域的截图，确认？", MsgBoxStyle.YesNoCancel, "提示")
+            If answer = vbCancel Then
                 ToolStripStatusLabel1.Text = "所需截屏数量计算完成，请点击 开始截屏 进行自动截屏和拼图操作"
                 Exit Sub
-            ElseIf tX9 = vbYes Then
+            ElseIf answer = vbYes Then
                 Call Button5_Click(sender, e) '人为地点击 <图片计算> 按钮
                 Exit Sub
             End If
@@ -210,25 +209,24 @@ Partial Public Class Form1
                 CaptureScreen() '【截屏】先将GE界面截屏放入 memoryImage 中
                 Cut_Photo()     '【裁剪】再将GE截屏文件按相应大小裁剪 后放入 Bmp 中
                 Dim g As Graphics = Graphics.FromImage(MyBmp) '从MyBmp文件创建一个Graphics对象
-                Dim rect0 As New Rectangle(0, 0, Bmp.Width, Bmp.Height) '所截的Bmp小区域
+                Dim srcRect As New Rectangle(0, 0, Bmp.Width, Bmp.Height) '所截的Bmp小区域
                 ' Tiles go at Bmp-sized offsets, column ct and row ct0. They fill MyBmp exactly
                 ' only if Cut_Photo yields tiles of half the panel size.
-                Dim rect1 As New Rectangle(Bmp.Width * ct, Bmp.Height * ct0, Bmp.Width, Bmp.Height) '设置目的矩形大小区域
-                g.DrawImage(Bmp, rect1, rect0, GraphicsUnit.Pixel) '拼图,将Bmp区域的图像绘制到MyBmp区域，要求设置最后一个参数 为 GraphicsUnit.Pixel，单位为 “像素”
+                Dim destRect As New Rectangle(Bmp.Width * ct, Bmp.Height * ct0, Bmp.Width, Bmp.Height) '设置目的矩形大小区域
+                g.DrawImage(Bmp, destRect, srcRect, GraphicsUnit.Pixel) '拼图,将Bmp区域的图像绘制到MyBmp区域，要求设置最后一个参数 为 GraphicsUnit.Pixel，单位为 “像素”
                 g.Dispose()
                 '以下为各种坐标的描述
                 If ptNum > 0 Then
                     If ptNum = pst1 Then '记录第m*n/3张图片的中心点经纬度坐标
-                        ' Despite the names, ptY0 holds the longitude of the left sample and ptX0
-                        ' the latitude of the top sample. Both are paired with this tile's
-                        ' top-left pixel stored below.
-                        ptY0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
-                        ptX0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+                        ' ptX0 holds the longitude of the left sample and ptY0 the latitude of the top
+                        ' sample, paired with this tile's top-left pixel stored below.
+                        ptX0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                        ptY0 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
                         ptX00 = Bmp.Width * ct   '记录该图片的左上角像素值
                         ptY00 = Bmp.Height * ct0   '记录该图片的左上角像素值
                     ElseIf ptNum * 2 = pst1 Then '记录第2m*n/3张图片的中心点经纬度坐标
-                        ptY1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
-                        ptX1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+                        ptX1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                        ptY1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
                         ptX11 = Bmp.Width * ct   '记录该图片的左上角像素值
                         ptY11 = Bmp.Height * ct0   '记录该图片的左上角像素值
                     End If
@@ -382,14 +380,14 @@ Partial Public Class Form1
             ' pixel (width,height) are tied to the left/top and right/bottom bounds.
             If ptX00 <> -999 Then '有三张或以上截屏
                 '第m*n/3张图片坐标
-                ptinstring20 = CType(ptX0, String)
-                MapInfo = MapInfo + "Point02,xy," + CType(ptX00, String) + "," + CType(ptY00, String) + ",in, deg, " + MapChange(ptinstring20, "la") + ", "
                 ptinstring20 = CType(ptY0, String)
+                MapInfo = MapInfo + "Point02,xy," + CType(ptX00, String) + "," + CType(ptY00, String) + ",in, deg, " + MapChange(ptinstring20, "la") + ", "
+                ptinstring20 = CType(ptX0, String)
                 MapInfo = MapInfo + MapChange(ptinstring20, "lon") + ", grid,   ,           ,           , " + vbCrLf
                 '第2m*n/3张图片坐标
-                ptinstring20 = CType(ptX1, String)
-                MapInfo = MapInfo + "Point03,xy," + CType(ptX11, String) + "," + CType(ptY11, String) + ",in, deg, " + MapChange(ptinstring20, "la") + ", "
                 ptinstring20 = CType(ptY1, String)
+                MapInfo = MapInfo + "Point03,xy," + CType(ptX11, String) + "," + CType(ptY11, String) + ",in, deg, " + MapChange(ptinstring20, "la") + ", "
+                ptinstring20 = CType(ptX1, String)
                 MapInfo = MapInfo + MapChange(ptinstring20, "lon") + ", grid,   ,           ,           , " + vbCrLf
             Else '截屏少于三张，采用拼图的左上角和右下角坐标
                 ptinstring20 = datainstring(ptinstring2, ",", 12)
@@ -423,8 +421,8 @@ Partial Public Class Form1
             MapInfo = MapInfo + "MMPLL,4, " + datainstring(ptinstring2, ",", 11) + ", " + datainstring(ptinstring2, ",", 14) + vbCrLf
             ' Length of the bottom edge from Point2Distance divided by the mosaic width in pixels
             ' gives the MM1B scale per pixel. Example: 2000 over 4000 pixels gives 0.5.
-            Dim size1 As Decimal = Point2Distance(datainstring(ptinstring2, ",", 13), datainstring(ptinstring2, ",", 14), datainstring(ptinstring2, ",", 11), datainstring(ptinstring2, ",", 14)) / (datainstring(ptinstring2, ",", 7))
-            MapInfo = MapInfo + "MM1B," + Format(size1, "#######0.0000000000000") + vbCrLf + "LL Grid Setup" + vbCrLf + "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" + _
+            Dim metresPerPixel As Decimal = Point2Distance(datainstring(ptinstring2, ",", 13), datainstring(ptinstring2, ",", 14), datainstring(ptinstring2, ",", 11), datainstring(ptinstring2, ",", 14)) / (datainstring(ptinstring2, ",", 7))
+            MapInfo = MapInfo + "MM1B," + Format(metresPerPixel, "#######0.0000000000000") + vbCrLf + "LL Grid Setup" + vbCrLf + "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" + _
                 vbCrLf + "Other Grid Setup" + vbCrLf + "GRGRID,No,No Grid,Yes,255,16711680,No Labels,0,16777215,8,1,Yes,No,No,x" + _
                 vbCrLf + "MOP,Map Open Position,0,0" + vbCrLf
             MapInfo = MapInfo + "IWH,Map Image Width/Height," + datainstring(ptinstring2, ",", 7) + "," + datainstring(ptinstring2, ",", 8) + vbCrLf

@@ -100,38 +100,38 @@ Partial Public Class Form1
         ' The pause lets the view settle before terrain points are sampled.
         Thread.Sleep(iSleep)
 
-        Dim lon_lat_dd, lon_lat_dd2, lon_lat_zone, lon_lat_zone2 As Decimal
-        lon_lat_dd = 0
-        lon_lat_dd2 = 0
-        lon_lat_zone = 0
-        lon_lat_zone2 = 0
+        Dim lon_dd, lat_dd, lon_zone, lat_zone As Decimal
+        lon_dd = 0
+        lat_dd = 0
+        lon_zone = 0
+        lat_zone = 0
 
 
         ' The longitude difference between screen points 0.5 and -0.5 is the step that one shot
         ' covers at range0.
-        lon_lat_dd = Format(khapp.GetPointOnTerrainFromScreenCoords((0.5), 0).Longitude, "###0.0000000000000") - _
+        lon_dd = Format(khapp.GetPointOnTerrainFromScreenCoords((0.5), 0).Longitude, "###0.0000000000000") - _
             Format(khapp.GetPointOnTerrainFromScreenCoords((-0.5), 0).Longitude, "###0.0000000000000")
 
-        lon_lat_dd2 = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000") - _
+        lat_dd = Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000") - _
            Format(khapp.GetPointOnTerrainFromScreenCoords(0, -0.5).Latitude, "###0.0000000000000")
 
         ' Round up to whole shots. For example, a span of 0.25 with a step of 0.1 gives 2.5, so 3
         ' shots; exactly 2.0 stays 2, and anything below 1 becomes 1.
-        lon_lat_zone = Math.Abs(Me.lon1 - Me.lon2) / lon_lat_dd
-        If lon_lat_zone < 1 Then
+        lon_zone = Math.Abs(Me.lon1 - Me.lon2) / lon_dd
+        If lon_zone < 1 Then
             TextBox7.Text = 1
-        ElseIf Int(lon_lat_zone) = lon_lat_zone Then
-            TextBox7.Text = Int(lon_lat_zone)
-        Else : TextBox7.Text = Int(lon_lat_zone) + 1
+        ElseIf Int(lon_zone) = lon_zone Then
+            TextBox7.Text = Int(lon_zone)
+        Else : TextBox7.Text = Int(lon_zone) + 1
         End If
 
 
-        lon_lat_zone2 = Math.Abs(Me.la1 - Me.la2) / lon_lat_dd2
-        If lon_lat_zone2 < 1 Then
+        lat_zone = Math.Abs(Me.la1 - Me.la2) / lat_dd
+        If lat_zone < 1 Then
             TextBox8.Text = 1
-        ElseIf Int(lon_lat_zone2) = lon_lat_zone2 Then
-            TextBox8.Text = Int(lon_lat_zone2)
-        Else : TextBox8.Text = Int(lon_lat_zone2) + 1
+        ElseIf Int(lat_zone) = lat_zone Then
+            TextBox8.Text = Int(lat_zone)
+        Else : TextBox8.Text = Int(lat_zone) + 1
         End If
 
 
@@ -172,14 +172,14 @@ Partial Public Class Form1
 
     '获得短值名称
     Private Function getShortOne(ByVal strSource As String) As String
-        Dim iprosition As Integer = 0
+        Dim iPosition As Integer = 0
 
-        iprosition = strSource.IndexOf(".")
+        iPosition = strSource.IndexOf(".")
         Dim strOne As String = ""
-        strOne = strSource.Substring(iprosition + 1)
+        strOne = strSource.Substring(iPosition + 1)
         strOne = strOne.Substring(0, 4)
 
-        Return strSource.Substring(0, iprosition) + "." + strOne
+        Return strSource.Substring(0, iPosition) + "." + strOne
 
     End Function
 
