@@ -401,65 +401,64 @@ Partial Public Class Form1
                 GetHWght()
             End If
 
-            ' Field 4 is the camera range. Fields 11 to 14 are read as left longitude, top
-            ' latitude, right longitude and bottom latitude, going by how the branches below use
-            ' them.
+            ' Field 4 is the camera range. Fields 11 to 14 are the left longitude, top
+            ' latitude, right longitude and bottom latitude.
             NearM = CType(datainstring(strLibO, ",", 9), Integer)
             NearN = CType(datainstring(strLibO, ",", 10), Integer)
             NearKH.Range = CType(datainstring(strLibO, ",", 4), Double)
-            Dim pMW1, pMW2, pMH1, pMH2 As Decimal '原图坐标
-            pMW1 = CType(datainstring(strLibO, ",", 11), Decimal)
-            pMW2 = CType(datainstring(strLibO, ",", 12), Decimal)
-            pMH1 = CType(datainstring(strLibO, ",", 13), Decimal)
-            pMH2 = CType(datainstring(strLibO, ",", 14), Decimal)
+            Dim pLeft, pTop, pRight, pBottom As Decimal '原图坐标
+            pLeft = CType(datainstring(strLibO, ",", 11), Decimal)
+            pTop = CType(datainstring(strLibO, ",", 12), Decimal)
+            pRight = CType(datainstring(strLibO, ",", 13), Decimal)
+            pBottom = CType(datainstring(strLibO, ",", 14), Decimal)
             Dim pXj1, pXj2, pYw1, pYw2 As Decimal
             pXj1 = 0 : pYw1 = 0 : pXj2 = 0 : pYw2 = 0   '设定初始值为0
             If Form6.RadioButton2.Checked = True Then
-                pYw1 = pMW2  '定位屏幕 上边纬度
-                pYw2 = pMH2  '定位屏幕 下边纬度
-                pXj1 = pMH1  '定位屏幕 左边经度
-                pXj2 = pMH1 + (pMH1 - pMW1)  '定位屏幕 向右边界经度
+                pYw1 = pTop  '定位屏幕 上边纬度
+                pYw2 = pBottom  '定位屏幕 下边纬度
+                pXj1 = pRight  '定位屏幕 左边经度
+                pXj2 = pRight + (pRight - pLeft)  '定位屏幕 向右边界经度
                 NearPos = 1
                 ' The new focus mirrors field 15 across the old right edge, e.g. right edge 120
                 ' and field 15 at 119 give 121, so the neighbour frame continues at the same
                 ' spacing.
-                NearKH.FocusPointLongitude = CType(pMH1, Double) + (CType(pMH1, Double) - CType(datainstring(strLibO, ",", 15), Double))
+                NearKH.FocusPointLongitude = CType(pRight, Double) + (CType(pRight, Double) - CType(datainstring(strLibO, ",", 15), Double))
                 NearKH.FocusPointLatitude = CType(datainstring(strLibO, ",", 3), Double)
             ElseIf Form6.RadioButton3.Checked = True Then
-                pXj1 = pMW1 '定位屏幕 左边经度
-                pXj2 = pMH1 '定位屏幕 右边经度
-                pYw1 = pMH2 '定位屏幕 上边纬度
-                pYw2 = pMH2 - (pMW2 - pMH2) '定位屏幕 向下边界纬度
+                pXj1 = pLeft '定位屏幕 左边经度
+                pXj2 = pRight '定位屏幕 右边经度
+                pYw1 = pBottom '定位屏幕 上边纬度
+                pYw2 = pBottom - (pTop - pBottom) '定位屏幕 向下边界纬度
                 NearPos = 1
                 NearKH.FocusPointLongitude = CType(datainstring(strLibO, ",", 2), Double)
                 ' Mirrors field 16 across the old bottom edge: bottom 30 and field 16 at 31 give
                 ' 29.
-                NearKH.FocusPointLatitude = CType(pMH2, Double) - (CType(datainstring(strLibO, ",", 16), Double) - CType(pMH2, Double))
+                NearKH.FocusPointLatitude = CType(pBottom, Double) - (CType(datainstring(strLibO, ",", 16), Double) - CType(pBottom, Double))
             ElseIf Form6.RadioButton4.Checked = True Then
-                pYw1 = pMW2 '定位屏幕 上边纬度
-                pYw2 = pMH2 '定位屏幕 下边纬度
-                pXj1 = pMW1 - (pMH1 - pMW1) '定位屏幕 向左边界
-                pXj2 = pMW1 '定位屏幕 右边经度
+                pYw1 = pTop '定位屏幕 上边纬度
+                pYw2 = pBottom '定位屏幕 下边纬度
+                pXj1 = pLeft - (pRight - pLeft) '定位屏幕 向左边界
+                pXj2 = pLeft '定位屏幕 右边经度
                 NearPos = 2
                 ' Mirrors the old focus longitude (field 2) across the left edge: left 100 and
                 ' field 2 at 101 give 99.
-                NearKH.FocusPointLongitude = CType(pMW1, Double) - (CType(datainstring(strLibO, ",", 2), Double) - CType(pMW1, Double))
+                NearKH.FocusPointLongitude = CType(pLeft, Double) - (CType(datainstring(strLibO, ",", 2), Double) - CType(pLeft, Double))
                 NearKH.FocusPointLatitude = CType(datainstring(strLibO, ",", 16), Double)
             ElseIf Form6.RadioButton5.Checked = True Then
-                pXj1 = pMW1 '定位屏幕 左边经度
-                pXj2 = pMH1 '定位屏幕 右边经度
-                pYw1 = pMW2 + (pMW2 - pMH2) '定位屏幕 向上边界
-                pYw2 = pMW2 '定位屏幕 下边纬度
+                pXj1 = pLeft '定位屏幕 左边经度
+                pXj2 = pRight '定位屏幕 右边经度
+                pYw1 = pTop + (pTop - pBottom) '定位屏幕 向上边界
+                pYw2 = pTop '定位屏幕 下边纬度
                 NearPos = 2
                 NearKH.FocusPointLongitude = CType(datainstring(strLibO, ",", 15), Double)
                 ' Mirrors the old focus latitude (field 3) across the top edge: top 40 and field 3
                 ' at 39 give 41.
-                NearKH.FocusPointLatitude = CType(pMW2, Double) + (CType(pMW2, Double) - CType(datainstring(strLibO, ",", 3), Double))
+                NearKH.FocusPointLatitude = CType(pTop, Double) + (CType(pTop, Double) - CType(datainstring(strLibO, ",", 3), Double))
             Else
-                pXj1 = pMW1 '定位屏幕 左边经度
-                pXj2 = pMH1 '定位屏幕 右边经度
-                pYw1 = pMW2 '定位屏幕 上边纬度
-                pYw2 = pMH2 '定位屏幕 下边纬度
+                pXj1 = pLeft '定位屏幕 左边经度
+                pXj2 = pRight '定位屏幕 右边经度
+                pYw1 = pTop '定位屏幕 上边纬度
+                pYw2 = pBottom '定位屏幕 下边纬度
                 NearPos = 1
                 NearKH.FocusPointLongitude = CType(datainstring(strLibO, ",", 2), Double)
                 NearKH.FocusPointLatitude = CType(datainstring(strLibO, ",", 3), Double)
@@ -475,7 +474,7 @@ Partial Public Class Form1
                 Exit Sub
             End If
 
-            DrawRect(pMW1, pMW2, pMH1, pMH2, pXj1, pYw1, pXj2, pYw2)
+            DrawRect(pLeft, pTop, pRight, pBottom, pXj1, pYw1, pXj2, pYw2)
 
             Form6.Button1.Enabled = True
             ToolStripStatusLabel1.Text = objFile & " 可以实现邻接拼图。请选择 开始邻接拼图 ，进行邻接拼图操作"
