@@ -185,11 +185,11 @@ Partial Public Class Form1
                 End If
             End While
 
-            Dim Hp2 As Integer = -999
-            Dim Hp3 As Integer = -999
+            Dim refX1 As Integer = -999
+            Dim refX2 As Integer = -999
             ' The Hp1-th and (2*Hp1)-th capture of each mosaic supply two interior calibration
             ' points. Example: 20 x 15 = 300 captures gives captures 100 and 200. With fewer than
-            ' 3 captures Hp1 is 0, Hp2 stays -999, and the image corners are used instead.
+            ' 3 captures Hp1 is 0, refX1 stays -999, and the image corners are used instead.
             Dim Hp1 As Integer = Int(ippP * ippN / 3)
             Dim PtscXX As String = strOne
 
@@ -218,7 +218,7 @@ Partial Public Class Form1
             Dim ii As Integer = 0
             Dim iPic As Integer = 0
             Dim myDate2 As Date
-            Dim CopyRight As String
+            Dim MapText As String
             Dim sCoord As String
             Dim bInfo As Byte()
 
@@ -226,12 +226,12 @@ Partial Public Class Form1
             ' row by row from 001.
             For MM = 0 To j1 - 1
                 For NN = 0 To iPhotoN - 1
-                    Dim twHp1 As Decimal = 0
-                    Dim twHp11 As Decimal = 0
-                    Dim Hp2Y As Integer = 0
-                    Dim twHp3 As Decimal = 0
-                    Dim twHp33 As Decimal = 0
-                    Dim Hp3Y As Integer = 0
+                    Dim refLat1 As Decimal = 0
+                    Dim refLon1 As Decimal = 0
+                    Dim refY1 As Integer = 0
+                    Dim refLat2 As Decimal = 0
+                    Dim refLon2 As Decimal = 0
+                    Dim refY2 As Integer = 0
                     iCount = 0
                     iPic = iPic + 1
                     Thread.Sleep(iSleep)
@@ -292,16 +292,16 @@ Partial Public Class Form1
                                 If Hp1 = iCount Then
                                     ' The longitude of the left edge and the latitude of the top
                                     ' edge give the top-left corner of this capture, which matches
-                                    ' pixel (Hp2, Hp2Y) in the mosaic.
-                                    twHp11 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
-                                    twHp1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
-                                    Hp2 = Bmp.Width * iLeft
-                                    Hp2Y = Bmp.Height * jTop
+                                    ' pixel (refX1, refY1) in the mosaic.
+                                    refLon1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                                    refLat1 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+                                    refX1 = Bmp.Width * iLeft
+                                    refY1 = Bmp.Height * jTop
                                 ElseIf Hp1 * 2 = iCount Then
-                                    twHp33 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
-                                    twHp3 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
-                                    Hp3 = Bmp.Width * iLeft
-                                    Hp3Y = Bmp.Height * jTop
+                                    refLon2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(-0.5, 0).Longitude, "###0.0000000000000"))
+                                    refLat2 = CDec(Format(khapp.GetPointOnTerrainFromScreenCoords(0, 0.5).Latitude, "###0.0000000000000"))
+                                    refX2 = Bmp.Width * iLeft
+                                    refY2 = Bmp.Height * jTop
                                 End If
                             End If
 
@@ -457,7 +457,7 @@ Partial Public Class Form1
                         pic_Name2 = pic_Name2 & ".map"
 
                         PtscXX = strOne
-                        CopyRight = "OziExplorer Map Data File Version 2.2" & vbCrLf _
+                        MapText = "OziExplorer Map Data File Version 2.2" & vbCrLf _
                                     & pic_Name3 & vbCrLf _
                                     & s1 & vbCrLf _
                                     & "1 ,Map Code," & vbCrLf _
@@ -467,46 +467,46 @@ Partial Public Class Form1
                                     & "Magnetic Variation,,,E" & vbCrLf _
                                     & "Map Projection,Latitude/Longitude,PolyCal,No,AutoCalOnly,No,BSBUseWPX,No" & vbCrLf
                         sCoord = datainstring(PtscXX, ",", 3)
-                        CopyRight = CopyRight & "Point01,xy," & datainstring(PtscXX, ",", 5) / 4 & "," & datainstring(PtscXX, ",", 6) / 4 & _
+                        MapText = MapText & "Point01,xy," & datainstring(PtscXX, ",", 5) / 4 & "," & datainstring(PtscXX, ",", 6) / 4 & _
                         ",in, deg, " & MapChange(sCoord, "la") & ", "
                         sCoord = datainstring(PtscXX, ",", 2)
-                        CopyRight = CopyRight & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
+                        MapText = MapText & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
 
                         ' Interior points, when recorded, give the calibration more spread.
                         ' Otherwise the top-left corner (0,0) and the bottom-right corner (width,
                         ' height) are used.
-                        If Hp2 <> -999 Then
-                            sCoord = CStr(twHp1)
-                            CopyRight = CopyRight & "Point02,xy," & Hp2 & "," & Hp2Y & _
+                        If refX1 <> -999 Then
+                            sCoord = CStr(refLat1)
+                            MapText = MapText & "Point02,xy," & refX1 & "," & refY1 & _
                             ",in, deg, " & MapChange(sCoord, "la") & ", "
-                            sCoord = CStr(twHp11)
-                            CopyRight = CopyRight & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
-                            sCoord = CStr(twHp3)
-                            CopyRight = CopyRight & "Point03,xy," & Hp3 & "," & Hp3Y & _
+                            sCoord = CStr(refLon1)
+                            MapText = MapText & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
+                            sCoord = CStr(refLat2)
+                            MapText = MapText & "Point03,xy," & refX2 & "," & refY2 & _
                             ",in, deg, " & MapChange(sCoord, "la") & ", "
-                            sCoord = CStr(twHp33)
-                            CopyRight = CopyRight & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
+                            sCoord = CStr(refLon2)
+                            MapText = MapText & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
                         Else
                             sCoord = datainstring(PtscXX, ",", 12)
-                            CopyRight = CopyRight & "Point02,xy,    0,    0,in, deg, " & MapChange(sCoord, "la") & ", "
+                            MapText = MapText & "Point02,xy,    0,    0,in, deg, " & MapChange(sCoord, "la") & ", "
 
                             sCoord = datainstring(PtscXX, ",", 11)
-                            CopyRight = CopyRight & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
+                            MapText = MapText & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
                             sCoord = datainstring(PtscXX, ",", 14)
-                            CopyRight = CopyRight & "Point03,xy," & datainstring(PtscXX, ",", 7) & "," & datainstring(PtscXX, ",", 8) & _
+                            MapText = MapText & "Point03,xy," & datainstring(PtscXX, ",", 7) & "," & datainstring(PtscXX, ",", 8) & _
                             ",in, deg, " & MapChange(sCoord, "la") & ", "
                             sCoord = datainstring(PtscXX, ",", 13)
-                            CopyRight = CopyRight & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
+                            MapText = MapText & MapChange(sCoord, "lon") & ", grid,   ,           ,           , " & vbCrLf
                         End If
                         ' Points 04 to 30 are written empty so the file always lists 30 point
                         ' slots.
                         For i1 = 4 To 30
-                            CopyRight = CopyRight & "Point" & Format(i1, "00") & ",xy,     ,     ,in, deg,    ,        ,,    ,        ,, grid,   ,           ,           , " & vbCrLf
+                            MapText = MapText & "Point" & Format(i1, "00") & ",xy,     ,     ,in, deg,    ,        ,,    ,        ,, grid,   ,           ,           , " & vbCrLf
                         Next
                         ' The four moving-map corners run from top-left to top-right, bottom-right
                         ' and bottom-left, pairing pixel corners with left/right longitude and
                         ' top/bottom latitude.
-                        CopyRight = CopyRight & "Projection Setup,,,,,,,,,," & vbCrLf _
+                        MapText = MapText & "Projection Setup,,,,,,,,,," & vbCrLf _
                                     & "Map Feature = MF ; Map Comment = MC     These follow if they exist" & vbCrLf _
                                     & "Track File = TF      These follow if they exist" & vbCrLf _
                                     & "Moving Map Parameters = MM?    These follow if they exist" & vbCrLf _
@@ -525,7 +525,7 @@ Partial Public Class Form1
                         ' from the right longitude to the left and divided by the image width.
                         Dim metresPerPixel As Decimal = Point2Distance(CDec(datainstring(PtscXX, ",", 13)), CDec(datainstring(PtscXX, ",", 14)), CDec(datainstring(PtscXX, ",", 11)), CDec(datainstring(PtscXX, ",", 14))) / CDbl(datainstring(PtscXX, ",", 7))
 
-                        CopyRight = CopyRight & "MM1B," & Format(metresPerPixel, "#######0.0000000000000") & vbCrLf _
+                        MapText = MapText & "MM1B," & Format(metresPerPixel, "#######0.0000000000000") & vbCrLf _
                                     & "LL Grid Setup" & vbCrLf _
                                     & "LLGRID,No,No Grid,Yes,255,16711680,0,No Labels,0,16777215,7,1,Yes,x" & vbCrLf _
                                     & "Other Grid Setup" & vbCrLf _
@@ -537,7 +537,7 @@ Partial Public Class Form1
                         ' survive in the file.
                         Try
                             Dim sWrite As New StreamWriter(pic_Name2, False, System.Text.Encoding.GetEncoding(54936))
-                            sWrite.Write(CopyRight.ToString)
+                            sWrite.Write(MapText.ToString)
                             sWrite.Close()
                         Catch ex As SystemException
                             MsgBox("无法存盘 .map 文件：" & pic_Name2, , "提示")
